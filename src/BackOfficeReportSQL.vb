@@ -397,6 +397,38 @@ Friend Class BackOfficeReportSQL
     End Function
 
     ''' <summary>
+    ''' Runs a query whose one value, the shop ID, is passed as the parameter @shopID.
+    ''' </summary>
+    Private Shared Function ListForShop(ByVal objCnn As MySqlConnection, ByVal sql As String, ByVal shopID As Integer) As DataTable
+        Dim resultTable As New DataTable
+        Using command As New MySqlCommand(sql, objCnn)
+            command.Parameters.AddWithValue("@shopID", shopID)
+            Using adapter As New MySqlDataAdapter(command)
+                adapter.Fill(resultTable)
+            End Using
+        End Using
+        Return resultTable
+    End Function
+
+    ''' <summary>
+    ''' The shop's row of ProductLevel, which also holds the shop's report settings.
+    ''' </summary>
+    Public Shared Function GetShopProperty(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal shopID As Integer) As DataTable
+        Return ListForShop(objCnn, "Select * From ProductLevel Where ProductLevelID = @shopID", shopID)
+    End Function
+
+    Public Shared Function GetShopSaleMode(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal shopID As Integer) As DataTable
+        Return ListForShop(objCnn, "Select SaleMode From ShopSaleMode Where ShopID = @shopID Order By SaleMode", shopID)
+    End Function
+
+    ''' <summary>
+    ''' The front program's properties of the shop: ProgramTypeID 1, keyed by the shop ID.
+    ''' </summary>
+    Public Shared Function GetShopProgramProperty(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal shopID As Integer) As DataTable
+        Return ListForShop(objCnn, "Select PropertyID, PropertyValue, PropertyTextValue From ProgramPropertyValue Where ProgramTypeID = 1 AND KeyID = @shopID", shopID)
+    End Function
+
+    ''' <summary>
     ''' On any exception this returns a new DataTable with no rows and no columns, so callers cannot
     ''' tell a failed query from an empty config.
     ''' </summary>

@@ -14,6 +14,9 @@ Module SessionReportGlobal
         AllSessionInOneDay
         EndDay
         PrintBankAccountDetail
+        EndTerminalDay
+        DisplayTodayType
+        DisplayEndDayArchiveSession
     End Enum
 
     Friend Enum PrintDiffAmountType
@@ -106,6 +109,19 @@ Module SessionReportGlobal
     Friend Const SESSIONFORM_MELDEMEX As Integer = 7
     Friend Const SESSIONFORM_FENMENIX As Integer = 8
     Friend Const SESSIONFORM_NOTPRINTREPORT As Integer = 99
+
+    ''' <summary>
+    ''' Session form codes, as SessionFormForDisplay returns them from program property 74.
+    ''' </summary>
+    Friend Enum SessionFormatType
+        NormalMode = SESSIONFORM_DEFAULT
+        TelralixTelecomHasSale = SESSIONFORM_TELRALIX
+        SessionModeStockOnly = SESSIONFORM_SYSARIA
+        SessionModeSaleAndStock = SESSIONFORM_OISHIBUFFET
+        SessionModelHasOnlySaleWithoutStock = SESSIONFORM_OBVEDOR
+        HasOnlySaleModeWithStockInPrintSession = SESSIONFORM_FENMENIX
+        SaleAndStockModeInPrintSession = SESSIONFORM_MELDEMEX
+    End Enum
 
     Friend Const SALESUMMARYSESSION_ALL As Integer = 0
     Friend Const SALESUMMARYSESSION_BYSALEMODE As Integer = 1

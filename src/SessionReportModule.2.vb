@@ -40,20 +40,20 @@ Partial Module SessionReportModule
                 showDiscountDetailByPromotion = False
         End Select
 
-        ' Cleared on every call. It only becomes True for ShowOnlyPOS2Receipt when
+        ' Cleared on every call. It only becomes True for AccountB when
         ' POS2ReceiptAccountType is 2.
         isCloneTransaction = False
 
         Dim strViewSummaryReceiptStatus As String
         Select Case viewAccountType
-            Case ViewReceiptAccountType.ShowOnlyPOS2Receipt
+            Case ViewReceiptAccountType.AccountB
                 strViewSummaryReceiptStatus = CStr(4)
 
                 If POS2ReceiptAccountType = 2 Then 'If clone then show clone
                     isCloneTransaction = True
                 End If
 
-            Case ViewReceiptAccountType.ShowSuccessSaleAndOpener
+            Case ViewReceiptAccountType.AccountA
                 strViewSummaryReceiptStatus = CStr(8)
             Case Else
                 strViewSummaryReceiptStatus = ""
@@ -89,19 +89,19 @@ Partial Module SessionReportModule
         Dim statusForStockOutInSession As String
         Dim viewCashOutStatus As String
         ' Each status is a comma-separated list that goes straight into the queries. For example,
-        ' DisplayAllSaleAndStockOnly gives sale "2, 11" and stock-out "5, 8, 12, 13".
+        ' CombineSaleAndStockOnlyTransaction gives sale "2, 11" and stock-out "5, 8, 12, 13".
         ' viewCashOutStatus is the status list for the stock-only summaries, not for the cash out
         ' query, which builds its own list.
         Select Case viewSaleAndStockOnlyType
-            Case DisplaySaleAndStockOnlyType.DisplayAllSaleAndStockOnly
+            Case DisplaySaleAndStockOnlyType.CombineSaleAndStockOnlyTransaction
                 viewCashOutStatus = "- 99"
                 statusForSaleInSession = CStr(2) & ", " & CStr(11)
                 statusForStockOutInSession = CStr(5) & ", " & CStr(8) & ", " & CStr(12) & ", " & CStr(13)
-            Case DisplaySaleAndStockOnlyType.DisplaySaleOnly
+            Case DisplaySaleAndStockOnlyType.OnlySaleTransaction
                 viewCashOutStatus = "-99"
                 statusForSaleInSession = CStr(2)
                 statusForStockOutInSession = CStr(5) & ", " & CStr(8)
-            Case DisplaySaleAndStockOnlyType.DisplayStockOnly
+            Case DisplaySaleAndStockOnlyType.OnlyStockOnlyTransaction
                 viewCashOutStatus = "-99"
                 statusForSaleInSession = CStr(11)
                 statusForStockOutInSession = CStr(12) & ", " & CStr(13)
@@ -272,7 +272,7 @@ Partial Module SessionReportModule
 
             If sessionFormatTypeInForm = SessionReportGlobal.SessionFormatType.NormalMode Then
                 Select Case displayType
-                    Case SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType, SessionReportGlobal.DisplaySessionType.DisplayPreviousSessionType
+                    Case SessionReportGlobal.DisplaySessionType.CurrentSession, SessionReportGlobal.DisplaySessionType.CompleteSession
                         cashoutstatus = cashoutstatus & ", " & CStr(5)
                 End Select
             End If
@@ -444,7 +444,7 @@ Partial Module SessionReportModule
             If POSUseDatabaseForEachTerminal = True Then
 
                 Select Case displayType
-                    Case SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType, SessionReportGlobal.DisplaySessionType.DisplayPreviousSessionType
+                    Case SessionReportGlobal.DisplaySessionType.CurrentSession, SessionReportGlobal.DisplaySessionType.CompleteSession
                         dtSessionTerminalEndDay = GetSessionTerminalEndDayDetail(dbUtil, conn, POSShopID, sessionStartDate, sessionEndDate)
                     Case Else
                         dtSessionTerminalEndDay = New DataTable
@@ -459,7 +459,7 @@ Partial Module SessionReportModule
                 ' computerID argument. This is the only query that gets both this value and
                 ' POSComputerID.
                 Select Case displayType
-                    Case SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType, SessionReportGlobal.DisplaySessionType.DisplayPreviousSessionType
+                    Case SessionReportGlobal.DisplaySessionType.CurrentSession, SessionReportGlobal.DisplaySessionType.CompleteSession
                         printComputerID = -1
                     Case Else
                         printComputerID = computerID
@@ -517,13 +517,13 @@ Partial Module SessionReportModule
                         ' This is a range over the enum values. Reordering or inserting
                         ' DisplaySessionType members changes which views get bank account data
                         ' when the property is 1.
-                        Case SessionReportGlobal.DisplaySessionType.DisplayEndDayArchiveSession To SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType
+                        Case SessionReportGlobal.DisplaySessionType.DisplayEndDayArchiveSession To SessionReportGlobal.DisplaySessionType.CurrentSession
                             dtSessionBankAccountInfo = GetSessionBankAccountDetailFromSessionDetailTemp(dbUtil, conn, POSComputerID)
                     End Select
                 ElseIf hasBankAccountFeature = 2 Then
                     Select Case displayType
-                        Case SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType, _
-                             SessionReportGlobal.DisplaySessionType.DisplayPreviousSessionType
+                        Case SessionReportGlobal.DisplaySessionType.CurrentSession, _
+                             SessionReportGlobal.DisplaySessionType.CompleteSession
                             dtSessionBankAccountInfo = GetSessionBankAccountDetailFromSessionDetailTemp(dbUtil, conn, POSComputerID)
                     End Select
                 End If
@@ -663,7 +663,7 @@ Partial Module SessionReportModule
                     Case SessionReportGlobal.DisplaySessionType.DisplayTodayType
                         isDisplayUnFinishTransactionSummary = True
 
-                    Case SessionReportGlobal.DisplaySessionType.DisplayCurrentSessionType
+                    Case SessionReportGlobal.DisplaySessionType.CurrentSession
                         ' Now.Date has no time of day, so this matches only when the stored
                         ' SessionDate is today with a zero time part.
                         If Now.Date = dtSessionDetail.Rows(0)("SessionDate") Then

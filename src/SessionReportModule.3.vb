@@ -30,7 +30,7 @@ Partial Module SessionReportModule
 
         Dim isDisplayComputer As Boolean
         Select Case displayType
-            Case SessionReportGlobal.DisplaySessionType.SeparateByComputerSession, SessionReportGlobal.DisplaySessionType.EndDay
+            Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                 Select Case sessionForm
                     Case SessionFormType.EndDay, SessionFormType.BeginDay
                         isDisplayComputer = False
@@ -124,7 +124,7 @@ Partial Module SessionReportModule
                 Next
             Else
                 Select Case displayType
-                    Case SessionReportGlobal.DisplaySessionType.SeparateByComputerSession, SessionReportGlobal.DisplaySessionType.EndDay
+                    Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                         ' When sessionForm is 6, only the first row flagged IsEndDaySession is
                         ' used. Its close comes from GetMelvilorCashAmount for that row's date and
                         ' ProductLevelID. Without such a row, all rows are summed.

@@ -52,17 +52,17 @@ Partial Module SessionReportModule
                 ' text when that type matches none of the three cases.
                 If displayType = SessionReportGlobal.DisplaySessionType.AllSessionInOneDay Then
                     Select Case saleStockOnlyType
-                        Case DisplaySaleAndStockOnlyType.ConsolidateSaleAndStock
+                        Case DisplaySaleAndStockOnlyType.CombineSaleAndStockOnlyTransaction
                             textHead = GetLanguageText(28, 14, "Consolidate Sale & Non Sale")
-                        Case DisplaySaleAndStockOnlyType.SaleItemOnly
+                        Case DisplaySaleAndStockOnlyType.OnlySaleTransaction
                             textHead = GetLanguageText(28, 15, "Consolidate Sale")
-                        Case DisplaySaleAndStockOnlyType.StockOnly
+                        Case DisplaySaleAndStockOnlyType.OnlyStockOnlyTransaction
                             textHead = GetLanguageText(28, 16, "Consolidate Non Sale")
                         Case Else
                             Select Case viewReceiptAccount
-                                Case ViewReceiptAccountType.Thai
+                                Case ViewReceiptAccountType.AccountA
                                     textHead = GetLanguageText(27, 137, "สรุปการขายประจำวัน") & " "
-                                Case ViewReceiptAccountType.English
+                                Case ViewReceiptAccountType.AccountB
                                     textHead = GetLanguageText(27, 138, "สรุปการขายประจำวัน") & " "
                                 Case Else
                                     textHead = GetLanguageText(27, 94, "สรุปการขายประจำวัน") & " "
@@ -70,9 +70,9 @@ Partial Module SessionReportModule
                     End Select
                 Else
                     Select Case viewReceiptAccount
-                        Case ViewReceiptAccountType.Thai
+                        Case ViewReceiptAccountType.AccountA
                             textHead = GetLanguageText(27, 95, "End Day") & " "
-                        Case ViewReceiptAccountType.English
+                        Case ViewReceiptAccountType.AccountB
                             textHead = GetLanguageText(27, 141, "End Day") & " "
                         Case Else
                             textHead = GetLanguageText(27, 142, "End Day") & " "
@@ -111,9 +111,9 @@ Partial Module SessionReportModule
 
             Case Else
                 Select Case viewReceiptAccount
-                    Case ViewReceiptAccountType.Thai
+                    Case ViewReceiptAccountType.AccountA
                         textHead = GetLanguageText(27, 139, "Shift Close") & " "
-                    Case ViewReceiptAccountType.English
+                    Case ViewReceiptAccountType.AccountB
                         textHead = GetLanguageText(27, 140, "Shift Close") & " "
                     Case Else
                         textHead = GetLanguageText(27, 97, "Shift Close") & " "

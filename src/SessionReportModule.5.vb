@@ -7,7 +7,7 @@ Partial Module SessionReportModule
 
     ''' <summary>
     ''' Adds the sale summary and average lines to reportList, either once per sale mode or once for
-    ''' the whole session, as _sessionFormat.AverageSaleModeType selects. NoAverage adds nothing,
+    ''' the whole session, as _sessionFormat.AverageSaleModeType selects. NoCalculate adds nothing,
     ''' not even the blank separator line.
     ''' </summary>
     Private Sub InsertTransactionAndCustomerAverage(ByVal dbUtil As CDBUtil, ByVal conn As MySqlConnection, ByVal displayType As SessionReportGlobal.DisplaySessionType, ByRef reportList As List(Of FrontReportForBackOffice_Data))
@@ -19,7 +19,7 @@ Partial Module SessionReportModule
         Dim AveragePrice As Decimal
 
         Select Case _sessionFormat.AverageSaleModeType
-            Case SessionReportGlobal.CalculateAverageSaleModeType.AverageAllTransaction
+            Case SessionReportGlobal.CalculateAverageSaleModeType.ByEachSaleMode
                 For i As Integer = 0 To dtSessionTransSummaryBySaleMode.Rows.Count - 1
                     ' DBNull price columns are written back as 0 in the shared table itself, so
                     ' any later reader of this row sees 0 instead of DBNull.
@@ -38,7 +38,7 @@ Partial Module SessionReportModule
                             ' AverageAfterDiscount takes ReceiptSalePrice plus ReceiptDiscount.
                             ' For example, 1,200 and 50 give 1,250.
                             PayPrice = dtSessionTransSummaryBySaleMode.Rows(i)("ReceiptSalePrice") + dtSessionTransSummaryBySaleMode.Rows(i)("ReceiptDiscount")
-                        Case SessionReportGlobal.CalculateAveragePriceType.AverageAfterVoid
+                        Case SessionReportGlobal.CalculateAveragePriceType.AverageBeforeVATAndServiceCharge
                             ' ExcludeVAT, ServiceCharge, OtherIncome and their VAT columns are not
                             ' reset from DBNull above, so this sum relies on the query returning
                             ' values for them. For example, 1,284 - (84 + 100 + 0 + 7 + 0) =
@@ -68,13 +68,13 @@ Partial Module SessionReportModule
                     UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sAverageString, sAmount, "", True)
 
                     ' The receipt block and the customer block are two separate Select statements,
-                    ' so TransactionAndCustomer falls into both. Both divide the same PayPrice.
+                    ' so DisplayAll falls into both. Both divide the same PayPrice.
                     Select Case _sessionFormat.DisplayAverageView
-                        Case SessionReportGlobal.DisplayAverageType.TransactionAndCustomer, SessionReportGlobal.DisplayAverageType.TransactionOnly
+                        Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerBill
                             Select Case displayType
-                                ' Back-date and end-of-day reports use the "today" captions. Every
+                                ' Whole-day and end-of-day reports use the "today" captions. Every
                                 ' other display type uses the "this session" captions.
-                                Case SessionReportGlobal.DisplaySessionType.Display_BackDateSession, SessionReportGlobal.DisplaySessionType.Display_EndDaySession
+                                Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                                     sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
                                 Case Else
                                     sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
@@ -103,9 +103,9 @@ Partial Module SessionReportModule
                             UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sAverageString, sAmount, "", False)
                     End Select
                     Select Case _sessionFormat.DisplayAverageView
-                        Case SessionReportGlobal.DisplayAverageType.TransactionAndCustomer, SessionReportGlobal.DisplayAverageType.CutomerOnly
+                        Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerCustomer
                             Select Case displayType
-                                Case SessionReportGlobal.DisplaySessionType.Display_BackDateSession, SessionReportGlobal.DisplaySessionType.Display_EndDaySession
+                                Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                                     sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
                                 Case Else
                                     sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
@@ -131,7 +131,7 @@ Partial Module SessionReportModule
                     End Select
                 Next
 
-            Case SessionReportGlobal.CalculateAverageSaleModeType.AverageAllSessionAndTransaction
+            Case SessionReportGlobal.CalculateAverageSaleModeType.ByAllSaleMode
 
                 ' This branch reads only Rows(0), so dtSessionTransSummary must hold at least one
                 ' row. An empty table throws IndexOutOfRangeException.
@@ -145,7 +145,7 @@ Partial Module SessionReportModule
                     dtSessionTransSummary.Rows(0)("ReceiptDiscount") = 0
                 End If
                 ' Here AverageAfterDiscount takes ReceiptPayPrice. Every other price type,
-                ' including AverageAfterVoid, takes ReceiptSalePrice plus ReceiptDiscount, and no
+                ' including AverageBeforeVATAndServiceCharge, takes ReceiptSalePrice plus ReceiptDiscount, and no
                 ' VAT or service charge is subtracted.
                 If _sessionFormat.AveragePriceType = SessionReportGlobal.CalculateAveragePriceType.AverageAfterDiscount Then
                     PayPrice = dtSessionTransSummary.Rows(0)("ReceiptPayPrice")
@@ -160,9 +160,9 @@ Partial Module SessionReportModule
                 UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sAverageString, sAmount, "", True)
 
                 Select Case _sessionFormat.DisplayAverageView
-                    Case SessionReportGlobal.DisplayAverageType.TransactionAndCustomer, SessionReportGlobal.DisplayAverageType.TransactionOnly
+                    Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerBill
                         Select Case displayType
-                            Case SessionReportGlobal.DisplaySessionType.Display_BackDateSession, SessionReportGlobal.DisplaySessionType.Display_EndDaySession
+                            Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                                 sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
                             Case Else
                                 sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
@@ -185,9 +185,9 @@ Partial Module SessionReportModule
                         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sAverageString, sAmount, "", False)
                 End Select
                 Select Case _sessionFormat.DisplayAverageView
-                    Case SessionReportGlobal.DisplayAverageType.TransactionAndCustomer, SessionReportGlobal.DisplayAverageType.CutomerOnly
+                    Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerCustomer
                         Select Case displayType
-                            Case SessionReportGlobal.DisplaySessionType.Display_BackDateSession, SessionReportGlobal.DisplaySessionType.Display_EndDaySession
+                            Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                                 sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
                             Case Else
                                 sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
@@ -210,7 +210,7 @@ Partial Module SessionReportModule
                         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sAverageString, sAmount, "", False)
                 End Select
 
-            Case SessionReportGlobal.CalculateAverageSaleModeType.NoAverage
+            Case SessionReportGlobal.CalculateAverageSaleModeType.NoCalculate
 
                 'do nothing
 

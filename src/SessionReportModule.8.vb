@@ -23,7 +23,7 @@ Partial Module SessionReportModule
         ' The footer block passed differs by display type, so each report gets its own configured
         ' footer.
         Select Case displayType
-            Case SessionReportGlobal.DisplaySessionType.All, SessionReportGlobal.DisplaySessionType.SaleAndPayType
+            Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                 dt = GetReceiptHeaderOrFooter(dbUtil, conn, clsUtilDataForBackOffice.POSShopID, 28)
             Case Else
                 dt = GetReceiptHeaderOrFooter(dbUtil, conn, clsUtilDataForBackOffice.POSShopID, 29)
@@ -41,7 +41,7 @@ Partial Module SessionReportModule
         If SessionReportGlobal.dtSessionTerminalEndDay.Rows.Count = 0 Then Exit Sub
         Dim noEndDayComputerNames() As String = {}
         Select Case displayType
-            Case SessionReportGlobal.DisplaySessionType.All, SessionReportGlobal.DisplaySessionType.SaleAndPayType
+            Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
                 For i As Integer = 0 To SessionReportGlobal.dtSessionTerminalEndDay.Rows.Count - 1
                     If SessionReportGlobal.dtSessionTerminalEndDay.Rows(i)("IsEndDay") = 0 Then
                         ' Grows the array by one for each terminal that has not closed its day,

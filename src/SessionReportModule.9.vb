@@ -41,7 +41,7 @@ StartOfShopProcess:
                 If previousShopID <> -100 Then
                     Dim printItemCode As Boolean
                     Select Case _sessionFormat.DisplaySessionProductType
-                        Case SessionFormat_Data.DisplaySessionProduct.Display
+                        Case SessionFormat_Data.DisplaySessionProduct.DisplayByEachSaleModeAndPrintGroupForAllSaleMode
                             ' With product display on, a shop with more than one sale mode prints
                             ' its summary without item codes and then adds a product-group summary
                             ' across all its sale modes. A shop with a single sale mode keeps item
@@ -51,7 +51,7 @@ StartOfShopProcess:
                             Else
                                 printItemCode = True
                             End If
-                        Case SessionFormat_Data.DisplaySessionProduct.DoNotDisplay
+                        Case SessionFormat_Data.DisplaySessionProduct.DisplayByGroupAllSaleMode
                             printItemCode = False
                         Case Else
                             printItemCode = True
@@ -104,13 +104,13 @@ StartOfShopProcess:
         If previousShopID <> -100 Then
             Dim printItemCode As Boolean
             Select Case _sessionFormat.DisplaySessionProductType
-                Case SessionFormat_Data.DisplaySessionProduct.Display
+                Case SessionFormat_Data.DisplaySessionProduct.DisplayByEachSaleModeAndPrintGroupForAllSaleMode
                     If summarySale.Length > 1 Then
                         printItemCode = False
                     Else
                         printItemCode = True
                     End If
-                Case SessionFormat_Data.DisplaySessionProduct.DoNotDisplay
+                Case SessionFormat_Data.DisplaySessionProduct.DisplayByGroupAllSaleMode
                     printItemCode = False
                 Case Else
                     printItemCode = True
@@ -134,7 +134,7 @@ StartOfShopProcess:
         End If
 
         If displaySumProductType = 2 Then
-            Call InsertSessionSummaryGroupForDoro(dbUtil, conn, sessionReportList)
+            Call InsertSessionSummaryGroupForTelralix(dbUtil, conn, sessionReportList)
         End If
 
         Dim dataDisplayType As String
@@ -535,7 +535,7 @@ StartOfShopProcess:
         Dim printCashDetail As Boolean
         Dim calculateShortOverData As Boolean
         ' EndDay and EndTerminalDay never print previous-shift detail, and their drawer section
-        ' depends on PrintCashInDrawerForEndDay. DailySummary and CloseSession use the configured
+        ' depends on PrintCashInDrawerForEndDay. AllSessionInOneDay and CloseSession use the configured
         ' diff type. Any other type always prints the diff amount. For all non-end-day types,
         ' previous-shift detail prints only while program property 19 is 0.
         Select Case displayType
@@ -548,7 +548,7 @@ StartOfShopProcess:
                     calculateShortOverData = True
                 End If
                 printCashDetail = False
-            Case DisplaySessionType.DailySummary, DisplaySessionType.CloseSession
+            Case DisplaySessionType.AllSessionInOneDay, DisplaySessionType.CloseSession
                 printDiffAmountTypeData = GetSessionPrintDiffAmountType()
                 If GetProgramPropertyValue(POSProgramPropertyList, 19, 0) = 0 Then
                     printCashDetail = True

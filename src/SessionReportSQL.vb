@@ -1266,7 +1266,7 @@ Class SessionReportSQL
                  " Round(ot.ReceiptPayPrice, " & noDecimalDigitForCalculatePrice & ") as CloneTotalPayPrice, " & _
                  " Round(ot2.ReceiptPayPrice, " & noDecimalDigitForCalculatePrice & ") as OriginalPayPrice " & _
                     "From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, HistoryOfCreateTransactionFromVoidTransaction h, OrderTransaction ot2, " & _
-                    " Documenttype dt Where ot.TransactionID = h.TransactionID AND ot.ComputerID = h.ComputerID AND  " & _
+                    " DocumentType dt Where ot.TransactionID = h.TransactionID AND ot.ComputerID = h.ComputerID AND  " & _
                     "ot.TransactionStatusID IN (" & transStatus & ") AND " & _
                     "h.FromVoidTransactionID = ot2.TransactionID AND  " & _
                     "h.FromVoidComputerID = ot2.ComputerID AND  " & _
@@ -1531,7 +1531,7 @@ Class SessionReportSQL
                     strCashOutOrderAmount = strCashOutOrderAmount & ", od.CashOutAmount as CashOutOrderAmount "
                 End If
                 sqlCmd = " Select ot.TransactionID, ot.ComputerID, od.OrderDetailID, od.ProductName, " & _
-                        " Round(od.CashOutPrice, " & noDecimalDigitForCalculatePrice & "), " & _
+                        " Round(od.CashOutPrice, " & noDecimalDigitForCalculatePrice & ") as CashOutPrice, " & _
                         " od.CashOutType, ot.ShopID, ot.SessionID, od.OrderStatusID, ot.TransactionStatusID, " & _
                         " ot.CashMovement, ot.ComputerID as SessionComputerID, ot.CashOutDateTime " & strCashOutOrderAmount & _
                         " From SessionDetailTemp" & CStr(sessionComID) & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
@@ -1547,7 +1547,7 @@ Class SessionReportSQL
                     strCashOutOrderAmount = strCashOutOrderAmount & ", 1 as CashOutOrderAmount "
                 End If
                 sqlCmd = "Select c.ProductCode, c.ProductName, ot.TransactionID, ot.ComputerID, ot.OrderDetailID, " & _
-                        " Round(ot.CashOutPrice, " & noDecimalDigitForCalculatePrice & "), ot.CashOutType, " & _
+                        " Round(ot.CashOutPrice, " & noDecimalDigitForCalculatePrice & ") as CashOutPrice, ot.CashOutType, " & _
                          " ot.ShopID, ot.SessionID, ot.OrderStatusID, ot.TransactionStatusID, ot.CashMovement, c.Deleted, ot.ComputerID as SessionComputerID, " & _
                          " ot.CashOutDateTime, ot.CashOutOrderAmount From CashOutProducts c LEFT OUTER JOIN ( " & _
                          "Select ot.TransactionID, ot.ComputerID, od.OrderDetailID, od.ProductName, od.CashOutPrice, " & _
@@ -1611,7 +1611,7 @@ Class SessionReportSQL
                " ProductLevelID = " & sessionShopID & " AND SessionDate = " & sessionDate
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
-        sqlCmd = " Select ot.SessionID, ot.ComputerID, od.CashOutType, " & _
+        sqlCmd = " Select ot.SessionID, ot.ComputerID, " & _
                 " Sum(Round(TotalCashOutPrice, " & noDecimalDigitForCalculatePrice & ") * ot.CashMovement) as TotalCashInOut " & _
                 " From PreviousSessionForCashInOut" & CStr(sessionComID) & " s, CashOutOrderTransaction ot " & _
                 " Where ot.ComputerID = s.SessionComputerID AND ot.SessionID = s.SessionID AND " & _

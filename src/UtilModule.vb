@@ -40,7 +40,7 @@ Friend Sub InitialFrontUtilVariable(ByVal dbUtil As POSMySQL.POSControl.CDBUtil,
     POSLangID = langID
 End Sub
 
-Friend Sub InsertDataIntoBackOfficeReportList(ByVal reportList As List(Of FrontReportForBackOffice_Data), ByVal lineType As FrontReportForBackOffice_Data.ReportLineType, ByVal leftText As String, ByVal rightText As String, ByVal centerText As String, ByVal isUnderLine As Boolean)
+Friend Sub InsertDataIntoBackOfficeReportList(ByVal reportList As List(Of FrontReportForBackOffice_Data), ByVal lineType As FrontReportForBackOffice_Data.ReportLineType, Optional ByVal leftText As String = "", Optional ByVal rightText As String = "", Optional ByVal centerText As String = "", Optional ByVal isUnderLine As Boolean = False)
     ' Adds the line at the end, as a plain line that is neither header nor bold.
     InsertDataIntoBackOfficeReportList(reportList, lineType, leftText, rightText, centerText, isUnderLine, False, False, False)
 End Sub

@@ -425,6 +425,62 @@ Friend Class clsUtilDataForBackOffice
     End Function
 
     ''' <summary>
+    ''' Loads what the report reads of the shop: its property row (VAT, opening hours and the
+    ''' report settings of the same name), its sale modes, the deposit and exchange settings, the
+    ''' front table fields and the shop's program properties. POSShopID is set first, so every
+    ''' query runs for this shop even when it has no property row; the property row and the
+    ''' settings read from it then keep their earlier values and False is returned.
+    ''' </summary>
+    Public Shared Function SetShopPropertyAndOperateTimeVAT(ByVal dbUtil As CDBUtil, ByVal conn As MySqlConnection, ByVal shopID As Integer, ByVal computerID As Integer, ByVal saleDate As Date) As Boolean
+        POSShopID = shopID
+
+        POSShopSaleModeProperty = BackOfficeReportSQL.GetShopSaleMode(dbUtil, conn, shopID)
+        HasSaleMode_TakeAway = POSShopSaleModeProperty.Select("SaleMode = 2").Length > 0
+        HasSaleMode_Delivery = POSShopSaleModeProperty.Select("SaleMode = 3").Length > 0
+        HasSaleMode_Deposit = POSShopSaleModeProperty.Select("SaleMode = " & CInt(SaleMode.DepositSale)).Length > 0
+
+        Dim dtDeposit As DataTable = BackOfficeReportSQL.GetDepositProductID(dbUtil, conn)
+        DepositSaleMode_ConfigSetting = New DepositSaleModeSetting_Data
+        If dtDeposit.Rows.Count > 0 Then DepositSaleMode_ConfigSetting.DepositProductID = CInt(dtDeposit.Rows(0)("DepositProductID"))
+
+        dtOrderTransactionField = BackOfficeReportSQL.GetTransactionFieldData(dbUtil, conn, dtOrderDetailField, dtOrderProductSetLinkField, dtPayDetailField, dtPayByVoucherField, dtOtherIncomeField)
+        dtProductField = BackOfficeReportSQL.GetProductFieldData(dbUtil, conn, dtProductGroupField, dtProductDeptField)
+
+        POSHasRewardPoint = BackOfficeReportSQL.HasRewardPointFeature(dbUtil, conn, pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(saleDate))
+        POSExchangeConfig = New ExchangeCurrencyConfig_Data
+        POSExchangeConfig.ExchangeRateConfig = BackOfficeReportSQL.GetExchangeCurrencyConfig(dbUtil, conn)
+
+        POSProgramPropertyList = New List(Of ProgramProperty_Data)
+        Dim dtProgramProperty As DataTable = BackOfficeReportSQL.GetShopProgramProperty(dbUtil, conn, shopID)
+        For i As Integer = 0 To dtProgramProperty.Rows.Count - 1
+            Dim programProperty As New ProgramProperty_Data
+            programProperty.PropertyID = CInt(dtProgramProperty.Rows(i)("PropertyID"))
+            programProperty.PropertyValue = CInt(dtProgramProperty.Rows(i)("PropertyValue"))
+            If Not IsDBNull(dtProgramProperty.Rows(i)("PropertyTextValue")) Then programProperty.PropertyTextValue = CStr(dtProgramProperty.Rows(i)("PropertyTextValue"))
+            POSProgramPropertyList.Add(programProperty)
+        Next
+
+        Dim dtShop As DataTable = BackOfficeReportSQL.GetShopProperty(dbUtil, conn, shopID)
+        If dtShop.Rows.Count = 0 Then
+            Return False
+        End If
+        POSShopProperty = dtShop.Rows(0)
+        POSShopVAT = CDec(POSShopProperty("ShopVAT"))
+        POSShopOpenTime = saleDate.Add(CType(POSShopProperty("ShopOpenTime"), TimeSpan))
+        POSShopCloseTime = saleDate.Add(CType(POSShopProperty("ShopCloseTime"), TimeSpan))
+
+        POSHasCashOutFeature = CInt(POSShopProperty("HasCashOutFeature")) = 1
+        POSHasRedeemPoint = CInt(POSShopProperty("HasRedeemPoint")) = 1
+        POSCloneTransactionType = CInt(POSShopProperty("CloneTransactionType"))
+        POS2ReceiptAccountType = CInt(POSShopProperty("ReceiptAccountType"))
+        POSExchangeCurrncyFeature = CInt(POSShopProperty("ExchangeCurrencyFeature")) = 1
+        POSUseDatabaseForEachTerminal = CInt(POSShopProperty("UseDatabaseForEachTerminal")) = 1
+        POSSwitchProductNameInFront = CInt(POSShopProperty("SwitchProductNameInFront")) = 1
+        POSResetReceiptType = CInt(POSShopProperty("ResetReceiptType"))
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Maps the stored integer code (0 to 12) to RoundType. Any other code, including a
     ''' negative one, gives DontRound.
     ''' </summary>
