@@ -61,7 +61,11 @@ Module Program
             Case FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter : Return Compose("", c, "")
             Case FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight : Return Compose(l, "", r)
             Case FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column : Return Compose(l, c, r)
-            Case FrontReportForBackOffice_Data.ReportLineType.LineType_AccrossPage, FrontReportForBackOffice_Data.ReportLineType.LineType_Line : Return New String("-"c, Width)
+            Case FrontReportForBackOffice_Data.ReportLineType.LineType_AccrossPage, FrontReportForBackOffice_Data.ReportLineType.LineType_Line
+                Dim title As String = (l & " " & c).Trim()
+                If title = "" Then Return New String("-"c, Width)
+                title = " " & title & " "
+                Return title.PadLeft((Width + title.Length) \ 2, "-"c).PadRight(Width, "-"c)
             Case FrontReportForBackOffice_Data.ReportLineType.LineType_QRCode : Return c
             Case Else : Return ""   ' LineType_BlankLine
         End Select
