@@ -4,20 +4,7 @@ Imports POSBackOfficeReportFromFront.Tests.TestDatabase
 ''' The four public report functions on one day of sales, as the back office calls them.
 ''' </summary>
 Public Class ReportJobTests
-    Implements IDisposable
-
-    Private ReadOnly db As New TestDatabase
-    Private ReadOnly day As New Date(2026, 12, 14)
-    Private lines As List(Of FrontReportForBackOffice_Data)
-    Private resultText As String = "left by the caller"
-
-    Public Sub New()
-        db.InsertDayOfSales()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        db.Dispose()
-    End Sub
+    Inherits DayOfSalesTest
 
     <Fact>
     Public Sub SaleAndNonSaleArePrintedApart()

@@ -82,20 +82,7 @@ End Class
 ''' The summary's grouping by shop and sale mode and its discount arithmetic, on one day of sales.
 ''' </summary>
 Public Class SummaryRuleTests
-    Implements IDisposable
-
-    Private ReadOnly db As New TestDatabase
-    Private ReadOnly day As New Date(2026, 12, 14)
-    Private lines As List(Of FrontReportForBackOffice_Data)
-    Private resultText As String
-
-    Public Sub New()
-        db.InsertDayOfSales()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        db.Dispose()
-    End Sub
+    Inherits DayOfSalesTest
 
     Private Function SaleTotals() As List(Of String)
         Return lines.FindAll(Function(l) l.LeftText = "Sale Total : ").ConvertAll(Function(l) l.RightText)

@@ -5,20 +5,7 @@ Imports POSBackOfficeReportFromFront.Tests.TestDatabase
 ''' The shop's rows and program properties that shape the report, and the language file.
 ''' </summary>
 Public Class SettingsTests
-    Implements IDisposable
-
-    Private ReadOnly db As New TestDatabase
-    Private ReadOnly day As New Date(2026, 12, 14)
-    Private lines As List(Of FrontReportForBackOffice_Data)
-    Private resultText As String
-
-    Public Sub New()
-        db.InsertDayOfSales()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        db.Dispose()
-    End Sub
+    Inherits DayOfSalesTest
 
     <Fact>
     Public Sub FormatStringSessionFormAndLanguageFileTakeEffect()

@@ -76,3 +76,23 @@ Public Class TestDatabase
         ResetSharedState()
     End Sub
 End Class
+
+''' <summary>
+''' A test class whose every test gets its own database holding the day of sales.
+''' </summary>
+Public MustInherit Class DayOfSalesTest
+    Implements IDisposable
+
+    Protected ReadOnly db As New TestDatabase
+    Protected ReadOnly day As New Date(2026, 12, 14)
+    Protected lines As List(Of FrontReportForBackOffice_Data)
+    Protected resultText As String = "left by the caller"
+
+    Protected Sub New()
+        db.InsertDayOfSales()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        db.Dispose()
+    End Sub
+End Class
