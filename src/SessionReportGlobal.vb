@@ -8,6 +8,7 @@ Imports pRoMiSeProgramProperty
 Module SessionReportGlobal
 
     Friend Enum DisplaySessionType
+        DisplayEndDayArchiveSession
         CurrentSession
         CloseSession
         CompleteSession
@@ -16,7 +17,6 @@ Module SessionReportGlobal
         PrintBankAccountDetail
         EndTerminalDay
         DisplayTodayType
-        DisplayEndDayArchiveSession
     End Enum
 
     Friend Enum PrintDiffAmountType
