@@ -34,8 +34,8 @@ Partial Module SessionReportModule
                     End If
 
                     Select Case _sessionFormat.AveragePriceType
-                        Case SessionReportGlobal.CalculateAveragePriceType.AverageAfterDiscount
-                            ' AverageAfterDiscount takes ReceiptSalePrice plus ReceiptDiscount.
+                        Case SessionReportGlobal.CalculateAveragePriceType.AverageBeforeDiscount
+                            ' AverageBeforeDiscount takes ReceiptSalePrice plus ReceiptDiscount.
                             ' For example, 1,200 and 50 give 1,250.
                             PayPrice = dtSessionTransSummaryBySaleMode.Rows(i)("ReceiptSalePrice") + dtSessionTransSummaryBySaleMode.Rows(i)("ReceiptDiscount")
                         Case SessionReportGlobal.CalculateAveragePriceType.AverageBeforeVATAndServiceCharge

@@ -152,9 +152,7 @@ Partial Module SessionReportModule
                 ' Only the first matching "other" row is printed and added to the DocType totals.
                 foundRow = dtSessionStockOnlySummaryOther.Select("DocType = " & dtStockOnlyDetail.Rows(sm).Item("DocType"))
                 If foundRow.Length <> 0 Then
-                    ' The "other" label is appended to the current lineText value instead of
-                    ' replacing it.
-                    lineText = lineText & POSLanguageFunction.GetLanguageText(27, LanguageEnum.OtherTotal, "อื่น ๆ")
+                    lineText = POSLanguageFunction.GetLanguageText(27, LanguageEnum.OtherTotal, "อื่น ๆ")
                     pPrice = Format(foundRow(0).Item("TotalSalePrice"), StringFormat_Price)
                     pAmount = Format(foundRow(0).Item("TotalAmount"), StringFormat_Amount)
                     Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, lineText, pPrice, pAmount)

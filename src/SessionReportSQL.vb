@@ -830,6 +830,7 @@ Class SessionReportSQL
         Dim toDateTime As Date = Nothing
         Dim isEndSession As Boolean
         Dim i As Integer
+        isEndSession = False
         For i = 0 To dtSessionDetail.Rows.Count - 1
             If IsDBNull(dtSessionDetail.Rows(i)("OpenSessionDateTime")) = False Then
                 If fromDateTime > dtSessionDetail.Rows(i)("OpenSessionDateTime") Or fromDateTime = Nothing Then
@@ -838,7 +839,6 @@ Class SessionReportSQL
             Else
                 dtSessionDetail.Rows(i)("OpenSessionDateTime") = Date.MinValue
             End If
-            isEndSession = False
 
             If IsDBNull(dtSessionDetail.Rows(i)("CloseSessionDateTime")) = False Then
                 If toDateTime < dtSessionDetail.Rows(i)("CloseSessionDateTime") Or toDateTime = Nothing Then
@@ -1063,10 +1063,7 @@ Class SessionReportSQL
             whereSQL = " AND sp.TransactionStatusID IN (" & transStatus & ") "
         End If
         If orderStatus <> "" Then
-            If whereSQL <> "" Then
-                whereSQL = whereSQL & " AND "
-            End If
-            whereSQL = whereSQL & " sp.OrderStatusID IN (" & orderStatus & ") "
+            whereSQL = whereSQL & " AND sp.OrderStatusID IN (" & orderStatus & ") "
         End If
         If listAllPromotion = True Then
             Dim dtPromotion As DataTable

@@ -298,6 +298,7 @@ Friend Class clsUtilDataForBackOffice
             ' The new row only holds defaults and is not added to the table. Any column not
             ' set below keeps the column's default value.
             POSMainProperty = dtMainProperty.NewRow
+            POSMainProperty("YearSetting") = 0
             POSMainProperty("EachDiscountRoundType") = 0
             POSMainProperty("TotalDiscountRoundType") = 1
             POSMainProperty("ProductPriceRoundType") = 0

@@ -28,7 +28,7 @@ INSERT INTO SessionEndDayDetail (ProductLevelID, SessionDate, EndDayStaffID) VAL
 -- Bill 4: stock-only bill (status 11, document type 3), 5 Rice Bags (50), paid as Staff Meal.
 INSERT INTO OrderTransaction (TransactionID, ComputerID, ShopID, SessionID, CloseComputerID, PaidStaffID, TransactionStatusID, SaleMode, DocType, ReceiptYear, ReceiptMonth, ReceiptID, NoCustomer, OtherPercentDiscount, TransactionVATable, TransactionVAT, ReceiptPayPrice, ReceiptSalePrice, ReceiptDiscount)
     VALUES (1, 1, 1, 1, 1, 1, 2, 1, 1, 2026, 12, 1, 2, 0, 200, 13.08, 200, 200, 0),
-           (2, 1, 1, 2, 1, 1, 2, 2, 1, 2026, 12, 2, 1, 10, 144, 9.42, 144, 160, -16),
+           (2, 1, 1, 2, 1, 1, 2, 2, 1, 2026, 12, 2, 1, 10, 144, 9.42, 144, 144, 16),
            (3, 1, 1, 2, 1, 1, 5, 1, 1, 2026, 12, 3, 1, 0, 60, 3.93, 60, 60, 0),
            (4, 1, 1, 2, 1, 1, 11, 1, 3, 2026, 12, 1, 0, 0, 0, 0, 50, 50, 0);
 INSERT INTO OrderDetail (TransactionID, ComputerID, OrderDetailID, ProductID, Amount, SaleMode, OrderStatusID)

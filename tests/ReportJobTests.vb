@@ -20,6 +20,8 @@ Public Class ReportJobTests
         Assert.Equal("200.00", AmountOf(lines, "จ่ายด้วย Cash"))
         Assert.Equal("144.00", AmountOf(lines, "จ่ายด้วย Credit Card"))
         Assert.Equal("60.00", AmountOf(lines, "Void After Paid"))
+        ' The average of each sale mode is taken after the discount.
+        Assert.Equal("144.00", AmountOf(lines, "สรุป Take Away"))
         ' The stock-only bill is left out of the sales and summed in its own section.
         Assert.True(IndexOfLine(lines, "--Rice Bag") > IndexOfLine(lines, "สรุป Stock Only"))
         Assert.True(IndexOfLine(lines, "สรุป Stock Only") > IndexOfLine(lines, "Void Bill"))

@@ -28,6 +28,24 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub MissingMainPropertyRowFallsBackToDefaults()
+        db.Execute("DELETE FROM Property")
+        Assert.True(BackOfficeReportFromFront.Session_EndDaySessionReportList(db.DBUtil, db.Connection, 1, 1, 1, day, day, lines, resultText))
+        Assert.Equal("344.00", AmountOf(lines, "Total Sale"))
+    End Sub
+
+    <Fact>
+    Public Sub VoidOrdersAfterTheLastCloseCountWhileAnEarlierSessionIsOpen()
+        db.Execute("UPDATE Session SET CloseSessionDateTime = NULL WHERE SessionID = 1; " &
+                   "INSERT INTO ProgramPropertyValue (ProgramTypeID, PropertyID, KeyID, PropertyTextValue) VALUES (1, 3, 1, '0|0|0|0|0|0|0|0|1'); " &
+                   "INSERT INTO FrontFunctionDescription (FrontFunctionID, FrontFunctionGroupID, Description, DisplayInReport) VALUES (1, 1, 'Delete Order', 1); " &
+                   "INSERT INTO HistoryOfChangeDetailSubmitOrder (TransactionID, ComputerID, ChangeComputerID, FrontFunctionID, ChangeDateTime, ProductPrice, ChangeAmount) " &
+                   "VALUES (2, 1, 1, 1, '2026-12-14 23:00:00', 80, 1)")
+        Assert.True(BackOfficeReportFromFront.Session_EndDaySessionReportList(db.DBUtil, db.Connection, 1, 1, 1, day, day, lines, resultText))
+        Assert.Equal("80.00", AmountOf(lines, "Delete Order"))
+    End Sub
+
+    <Fact>
     Public Sub ShopRowTurnsCashInOutOnAndAnotherShopReloadsIt()
         db.Execute("UPDATE ProductLevel SET HasCashOutFeature = 1 WHERE ProductLevelID = 1; " &
                    "INSERT INTO CashOutOrderTransaction (TransactionID, ComputerID, SessionID, ShopID, TransactionStatusID, CashMovement, TotalCashOutPrice) VALUES (1, 1, 1, 1, 2, 1, 100); " &
