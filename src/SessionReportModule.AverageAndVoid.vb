@@ -51,13 +51,13 @@ Partial Module SessionReportModule
                     ' count and average lines, but under an empty caption.
                     Select Case dtSessionTransSummaryBySaleMode.Rows(i)("SaleMode")
                         Case 1
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 76, "สรุป Dine In ") '"สรุป Dine In "
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 76, "สรุป Dine In ") '"สรุป Dine In "
                         Case 2
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 77, "สรุป Take Away") '"สรุป Take Away"
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 77, "สรุป Take Away") '"สรุป Take Away"
                         Case 3
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 78, "สรุป Delivery") '"สรุป Delivery"
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 78, "สรุป Delivery") '"สรุป Delivery"
                         Case 4
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 79, "สรุปมัดจำ") '"สรุปมัดจำ"
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 79, "สรุปมัดจำ") '"สรุปมัดจำ"
                         Case Else
                             sAverageString = ""
                     End Select
@@ -75,9 +75,9 @@ Partial Module SessionReportModule
                                 ' Whole-day and end-of-day reports use the "today" captions. Every
                                 ' other display type uses the "this session" captions.
                                 Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
-                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
+                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
                                 Case Else
-                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
+                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
                             End Select
                             If Not IsDBNull(dtSessionTransSummaryBySaleMode.Rows(i)("TotalTransaction")) Then
                                 NumberOfRec = dtSessionTransSummaryBySaleMode.Rows(i)("TotalTransaction")
@@ -90,7 +90,7 @@ Partial Module SessionReportModule
                                 sAmount = "-"
                             End If
                             UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sNumberOfRec, sAmount, "", True)
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 82, "Avg. ต่อใบเสร็จ ") '"Avg. ต่อใบเสร็จ "
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 82, "Avg. ต่อใบเสร็จ ") '"Avg. ต่อใบเสร็จ "
                             ' A zero count gives an average of 0 instead of a Decimal
                             ' DivideByZeroException. For example, 1,500 over 12 receipts gives
                             ' 125.
@@ -106,9 +106,9 @@ Partial Module SessionReportModule
                         Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerCustomer
                             Select Case displayType
                                 Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
-                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
+                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
                                 Case Else
-                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
+                                    sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
                             End Select
                             ' Same as the receipt block, but the divisor is TotalCustomer. For
                             ' example, 1,500 over 20 customers gives 75.
@@ -120,7 +120,7 @@ Partial Module SessionReportModule
                                 sAmount = "-"
                             End If
                             UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sNumberOfRec, sAmount, "", True)
-                            sAverageString = POSLanguageFunction.GetLanguageText(27, 85, "Avg. ต่อลูกค้า ") '"Avg. ต่อลูกค้า "
+                            sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 85, "Avg. ต่อลูกค้า ") '"Avg. ต่อลูกค้า "
                             If NumberOfRec <> 0 Then
                                 AveragePrice = PayPrice / NumberOfRec
                             Else
@@ -152,7 +152,7 @@ Partial Module SessionReportModule
                 Else
                     PayPrice = dtSessionTransSummary.Rows(0)("ReceiptSalePrice") + dtSessionTransSummary.Rows(0)("ReceiptDiscount")
                 End If
-                sAverageString = POSLanguageFunction.GetLanguageText(27, 143, "สรุปการขาย") '"สรุปการขาย"
+                sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 143, "สรุปการขาย") '"สรุปการขาย"
                 sAmount = Format(PayPrice, clsUtilDataForBackOffice.StringFormat_Price)
 
                 'Insert Blank Line
@@ -163,9 +163,9 @@ Partial Module SessionReportModule
                     Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerBill
                         Select Case displayType
                             Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
-                                sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
+                                sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 80, "จำนวนใบเสร็จในวันนี้") '"จำนวนใบเสร็จในวันนี้"
                             Case Else
-                                sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
+                                sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 81, "จำนวนใบเสร็จในรอบนี้") '"จำนวนใบเสร็จในรอบนี้"
                         End Select
                         If Not IsDBNull(dtSessionTransSummary.Rows(0)("TotalTransaction")) Then
                             NumberOfRec = dtSessionTransSummary.Rows(0)("TotalTransaction")
@@ -175,7 +175,7 @@ Partial Module SessionReportModule
                             sAmount = "-"
                         End If
                         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sNumberOfRec, sAmount, "", True)
-                        sAverageString = POSLanguageFunction.GetLanguageText(27, 82, "Avg. ต่อใบเสร็จ ") '"Avg. ต่อใบเสร็จ "
+                        sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 82, "Avg. ต่อใบเสร็จ ") '"Avg. ต่อใบเสร็จ "
                         If NumberOfRec <> 0 Then
                             AveragePrice = PayPrice / NumberOfRec
                         Else
@@ -188,9 +188,9 @@ Partial Module SessionReportModule
                     Case SessionReportGlobal.DisplayAverageType.DisplayAll, SessionReportGlobal.DisplayAverageType.OnlyPerCustomer
                         Select Case displayType
                             Case SessionReportGlobal.DisplaySessionType.AllSessionInOneDay, SessionReportGlobal.DisplaySessionType.EndDay
-                                sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
+                                sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 83, "จำนวนลูกค้าในวันนี้") '"จำนวนลูกค้าในวันนี้"
                             Case Else
-                                sNumberOfRec = POSLanguageFunction.GetLanguageText(27, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
+                                sNumberOfRec = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 84, "จำนวนลูกค้าในรอบนี้") '"จำนวนลูกค้าในรอบนี้"
                         End Select
                         If Not IsDBNull(dtSessionTransSummary.Rows(0)("TotalCustomer")) Then
                             NumberOfRec = dtSessionTransSummary.Rows(0)("TotalCustomer")
@@ -200,7 +200,7 @@ Partial Module SessionReportModule
                             sAmount = "-"
                         End If
                         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sNumberOfRec, sAmount, "", True)
-                        sAverageString = POSLanguageFunction.GetLanguageText(27, 85, "Avg. ต่อลูกค้า ") '"Avg. ต่อลูกค้า "
+                        sAverageString = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 85, "Avg. ต่อลูกค้า ") '"Avg. ต่อลูกค้า "
                         If NumberOfRec <> 0 Then
                             AveragePrice = PayPrice / NumberOfRec
                         Else
@@ -242,7 +242,7 @@ Partial Module SessionReportModule
             ' below is always added, even when there are no voided bills; it then shows count 0
             ' and price 0.
             UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-            sVoidMenu = POSLanguageFunction.GetLanguageText(27, 151, "Void Order") '"Void Order"
+            sVoidMenu = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 151, "Void Order") '"Void Order"
             UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, sVoidMenu, "", "", True)
             For i As Integer = 0 To dtSessionVoidOrderFromHistory.Rows.Count - 1
                 If IsDBNull(dtSessionVoidOrderFromHistory.Rows(i)("Description")) Then
@@ -266,7 +266,7 @@ Partial Module SessionReportModule
         End If
 
         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-        sVoidMenu = POSLanguageFunction.GetLanguageText(27, 92, "Void Bill") '"Void Bill"
+        sVoidMenu = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 92, "Void Bill") '"Void Bill"
         UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, sVoidMenu, "", "", True)
         ' Counts every voided transaction row, whether or not any sale price matched it.
         NumberOfRec = dtSessionVoidTransaction.Rows.Count
@@ -292,7 +292,7 @@ Partial Module SessionReportModule
             dtSessionVoidTransaction.Rows(i)("TransactionPrice") += (dtSessionVoidTransaction.Rows(i)("ExcludeVAT") + dtSessionVoidTransaction.Rows(i)("ServiceCharge") + dtSessionVoidTransaction.Rows(i)("ServiceChargeVAT") - dtSessionVoidTransaction.Rows(i)("OtherAmountDiscount"))
             PayPrice += dtSessionVoidTransaction.Rows(i)("TransactionPrice")
         Next
-        sVoidMenu = POSLanguageFunction.GetLanguageText(27, 93, "Void After Paid") '"Void After Paid"
+        sVoidMenu = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, 93, "Void After Paid") '"Void After Paid"
         sVoidAmount = Format(NumberOfRec, clsUtilDataForBackOffice.StringFormat_Amount)
         sVoidPrice = Format(PayPrice, clsUtilDataForBackOffice.StringFormat_Price)
         ' The summary line comes before the per-bill lines, so every TransactionPrice must already

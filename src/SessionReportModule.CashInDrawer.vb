@@ -128,7 +128,7 @@ Partial Module SessionReportModule
                         ' When sessionForm is 6, only the first row flagged IsEndDaySession is
                         ' used. Its close comes from GetMelvilorCashAmount for that row's date and
                         ' ProductLevelID. Without such a row, all rows are summed.
-                        If sessionForm = 6 Then
+                        If sessionForm = SESSIONFORM_MELVILOR Then
                             Dim isFindIsEndDay As Boolean = False
                             For j As Integer = 0 To dtSessionDetail.Rows.Count - 1
                                 If dtSessionDetail.Rows(j)("IsEndDaySession") = 1 Then

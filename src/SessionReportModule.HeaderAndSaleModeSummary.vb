@@ -53,29 +53,29 @@ Partial Module SessionReportModule
                 If displayType = SessionReportGlobal.DisplaySessionType.AllSessionInOneDay Then
                     Select Case saleStockOnlyType
                         Case DisplaySaleAndStockOnlyType.CombineSaleAndStockOnlyTransaction
-                            textHead = GetLanguageText(28, 14, "Consolidate Sale & Non Sale")
+                            textHead = GetLanguageText(LANG_SESSION_DISPLAYALLSESSION, 14, "Consolidate Sale & Non Sale")
                         Case DisplaySaleAndStockOnlyType.OnlySaleTransaction
-                            textHead = GetLanguageText(28, 15, "Consolidate Sale")
+                            textHead = GetLanguageText(LANG_SESSION_DISPLAYALLSESSION, 15, "Consolidate Sale")
                         Case DisplaySaleAndStockOnlyType.OnlyStockOnlyTransaction
-                            textHead = GetLanguageText(28, 16, "Consolidate Non Sale")
+                            textHead = GetLanguageText(LANG_SESSION_DISPLAYALLSESSION, 16, "Consolidate Non Sale")
                         Case Else
                             Select Case viewReceiptAccount
                                 Case ViewReceiptAccountType.AccountA
-                                    textHead = GetLanguageText(27, 137, "สรุปการขายประจำวัน") & " "
+                                    textHead = GetLanguageText(LANG_SESSION_MAIN, 137, "สรุปการขายประจำวัน") & " "
                                 Case ViewReceiptAccountType.AccountB
-                                    textHead = GetLanguageText(27, 138, "สรุปการขายประจำวัน") & " "
+                                    textHead = GetLanguageText(LANG_SESSION_MAIN, 138, "สรุปการขายประจำวัน") & " "
                                 Case Else
-                                    textHead = GetLanguageText(27, 94, "สรุปการขายประจำวัน") & " "
+                                    textHead = GetLanguageText(LANG_SESSION_MAIN, 94, "สรุปการขายประจำวัน") & " "
                             End Select
                     End Select
                 Else
                     Select Case viewReceiptAccount
                         Case ViewReceiptAccountType.AccountA
-                            textHead = GetLanguageText(27, 95, "End Day") & " "
+                            textHead = GetLanguageText(LANG_SESSION_MAIN, 95, "End Day") & " "
                         Case ViewReceiptAccountType.AccountB
-                            textHead = GetLanguageText(27, 141, "End Day") & " "
+                            textHead = GetLanguageText(LANG_SESSION_MAIN, 141, "End Day") & " "
                         Case Else
-                            textHead = GetLanguageText(27, 142, "End Day") & " "
+                            textHead = GetLanguageText(LANG_SESSION_MAIN, 142, "End Day") & " "
                     End Select
                 End If
 
@@ -91,7 +91,7 @@ Partial Module SessionReportModule
 
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
 
-                textHead = GetLanguageText(27, 96, "ของร้าน") & SessionReportGlobal.dtSessionDetail.Rows(0)("ProductLevelName")
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 96, "ของร้าน") & SessionReportGlobal.dtSessionDetail.Rows(0)("ProductLevelName")
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
 
                 ' The terminal line is printed only when each terminal has its own database and no
@@ -105,18 +105,18 @@ Partial Module SessionReportModule
                     Else
                         textHead = CType(clsUtilDataForBackOffice.POSComputerProperty("ComputerName"), String)
                     End If
-                    textHead = GetLanguageText(27, 98, "ของเครื่อง") & " " & textHead
+                    textHead = GetLanguageText(LANG_SESSION_MAIN, 98, "ของเครื่อง") & " " & textHead
                     InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
                 End If
 
             Case Else
                 Select Case viewReceiptAccount
                     Case ViewReceiptAccountType.AccountA
-                        textHead = GetLanguageText(27, 139, "Shift Close") & " "
+                        textHead = GetLanguageText(LANG_SESSION_MAIN, 139, "Shift Close") & " "
                     Case ViewReceiptAccountType.AccountB
-                        textHead = GetLanguageText(27, 140, "Shift Close") & " "
+                        textHead = GetLanguageText(LANG_SESSION_MAIN, 140, "Shift Close") & " "
                     Case Else
-                        textHead = GetLanguageText(27, 97, "Shift Close") & " "
+                        textHead = GetLanguageText(LANG_SESSION_MAIN, 97, "Shift Close") & " "
                 End Select
 
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
@@ -131,7 +131,7 @@ Partial Module SessionReportModule
                     ' terminal line here and does not fall back to ComputerName.
                     If IsDBNull(clsUtilDataForBackOffice.POSComputerProperty("RegistrationNumber")) = False Then
                         If clsUtilDataForBackOffice.POSComputerProperty("RegistrationNumber") <> "" Then
-                            textHead = GetLanguageText(27, 98, "ของเครื่อง") & " " & clsUtilDataForBackOffice.POSComputerProperty("RegistrationNumber")
+                            textHead = GetLanguageText(LANG_SESSION_MAIN, 98, "ของเครื่อง") & " " & clsUtilDataForBackOffice.POSComputerProperty("RegistrationNumber")
                             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
                         End If
                     End If
@@ -139,30 +139,30 @@ Partial Module SessionReportModule
                     '//get registration number of that computer
                     Dim computerRegis As String = SessionReportSQL.GetComputerRegistrationNumber(dbUtil, conn, CType(SessionReportGlobal.dtSessionDetail.Rows(0)("ComputerID"), Integer))
                     If computerRegis <> "" Then
-                        textHead = GetLanguageText(27, 98, "ของเครื่อง") & " " & computerRegis
+                        textHead = GetLanguageText(LANG_SESSION_MAIN, 98, "ของเครื่อง") & " " & computerRegis
                         InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
                     End If
                 End If
 
-                textHead = GetLanguageText(27, 99, "ระหว่างเวลา") & " " & FormatDateTimeForDisplay(CType(SessionReportGlobal.dtSessionDetail.Rows(0)("OpenSessionDateTime"), Date), clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 99, "ระหว่างเวลา") & " " & FormatDateTimeForDisplay(CType(SessionReportGlobal.dtSessionDetail.Rows(0)("OpenSessionDateTime"), Date), clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
                 ' A session that is still open has no close time, so the end of the range is this
                 ' machine's clock. The print date further down comes from the server instead.
                 If IsDBNull(SessionReportGlobal.dtSessionDetail.Rows(0)("CloseSessionDateTime")) = False Then
-                    textHead &= " " & GetLanguageText(27, 62, "ถึง") & " " & FormatDateTimeForDisplay(CType(SessionReportGlobal.dtSessionDetail.Rows(0)("CloseSessionDateTime"), Date), clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
+                    textHead &= " " & GetLanguageText(LANG_SESSION_MAIN, 62, "ถึง") & " " & FormatDateTimeForDisplay(CType(SessionReportGlobal.dtSessionDetail.Rows(0)("CloseSessionDateTime"), Date), clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
                 Else
-                    textHead &= " " & GetLanguageText(27, 62, "ถึง") & " " & FormatDateTimeForDisplay(Now, clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
+                    textHead &= " " & GetLanguageText(LANG_SESSION_MAIN, 62, "ถึง") & " " & FormatDateTimeForDisplay(Now, clsUtilDataForBackOffice.StringFormat_Time, clsUtilDataForBackOffice.CurrentCultureString)
                 End If
 
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
 
-                textHead = GetLanguageText(27, 100, "ของคุณ") & sessionStaff.szStaffFirstName
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 100, "ของคุณ") & sessionStaff.szStaffFirstName
                 ' The staff code is appended unless IsSessionNotPrintStaffCode says otherwise. The
                 ' print-by line below is governed by bolNotPrintStaffCodeInSession, a separate
                 ' setting.
                 If IsSessionNotPrintStaffCode() = False Then textHead &= " (" & sessionStaff.szStaffCode & ")"
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
 
-                textHead = GetLanguageText(27, 96, "ของร้าน") & SessionReportGlobal.dtSessionDetail.Rows(0)("ProductLevelName")
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 96, "ของร้าน") & SessionReportGlobal.dtSessionDetail.Rows(0)("ProductLevelName")
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintCenter, "", "", textHead, False, True, False, False)
 
         End Select
@@ -173,13 +173,13 @@ Partial Module SessionReportModule
             ' property 77 being 0. When property 74 is 99, the print-by name is the session staff
             ' and no print date is printed. Otherwise it is the viewing staff, followed by the
             ' print date.
-            If GetProgramPropertyValue(clsUtilDataForBackOffice.POSProgramPropertyList, 74, 0) = 99 Then
+            If GetProgramPropertyValue(clsUtilDataForBackOffice.POSProgramPropertyList, 74, 0) = SESSIONFORM_NOTPRINTREPORT Then
                 If SessionReportGlobal.bolNotPrintStaffCodeInSession = False Then
                     textHead = sessionStaff.szStaffCode & " " & sessionStaff.szStaffFirstName
                 Else
                     textHead = sessionStaff.szStaffFirstName
                 End If
-                textHead = GetLanguageText(27, 101, "Print By    :") & " " & textHead
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 101, "Print By    :") & " " & textHead
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, textHead, "", "", False)
             Else
                 If SessionReportGlobal.bolNotPrintStaffCodeInSession = False Then
@@ -187,19 +187,19 @@ Partial Module SessionReportModule
                 Else
                     textHead = viewByStaff.szStaffFirstName
                 End If
-                textHead = GetLanguageText(27, 101, "Print By    :") & " " & textHead
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 101, "Print By    :") & " " & textHead
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, textHead, "", "", False)
 
                 ' The date comes from the server, so the printed time does not depend on this
                 ' terminal's clock.
                 Dim currentDateTime As Date = GetServerCurrentDateTime(dbUtil, conn)
-                textHead = GetLanguageText(27, 102, "Print Date :") & " " & FormatDateTimeForDisplay(currentDateTime, clsUtilDataForBackOffice.StringFormat_PrintReceiptDateTime, clsUtilDataForBackOffice.CurrentCultureString)
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 102, "Print Date :") & " " & FormatDateTimeForDisplay(currentDateTime, clsUtilDataForBackOffice.StringFormat_PrintReceiptDateTime, clsUtilDataForBackOffice.CurrentCultureString)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, textHead, "", "", False)
             End If
 
             '//print session receipt number range
             If SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows.Count > 0 Then
-                textHead = GetLanguageText(27, 103, "Receipt No. :") & " "
+                textHead = GetLanguageText(LANG_SESSION_MAIN, 103, "Receipt No. :") & " "
                 ' Printed once. Each row below then adds two lines, the lowest receipt ending in "
                 ' - " and then the highest.
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, textHead, "", "", True)  '//as a header
@@ -208,7 +208,7 @@ Partial Module SessionReportModule
                     ' becomes "" and missing IDs become 0, so a document type with no receipts
                     ' still prints a range.
                     If IsDBNull(SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("DocumentTypeHeader")) = True Then SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("DocumentTypeHeader") = ""
-                    If IsDBNull(SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MinReceiptID")) = True Then SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MinReceiptID") = CInt(0)
+                    If IsDBNull(SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MinReceiptID")) = True Then SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MinReceiptID") = 0
                     If IsDBNull(SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MaxReceiptID")) = True Then SessionReportGlobal.dtSessionMaxMinReceiptNumber.Rows(cnt1)("MaxReceiptID") = 0
                     ' ReceiptYear and ReceiptMonth go to GetReceiptHeader together with
                     ' POSResetReceiptType, so the printed number follows the receipt reset
@@ -253,11 +253,11 @@ Partial Module SessionReportModule
                 ' line then shows the net figure, for example price 500 and discount 50 print Sub
                 ' Total 500, Discount 50 and a mode line of 450.
                 If saleModeSummary(saleModeIndex).SummaryDiscount <> 0D Then
-                    textLeft = GetLanguageText(27, 134, "Sub Total")
+                    textLeft = GetLanguageText(LANG_SESSION_MAIN, 134, "Sub Total")
                     textPrice = Format$(sumPrice, clsUtilDataForBackOffice.StringFormat_Price)
                     InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, textLeft, textPrice, "", False)
 
-                    textLeft = GetLanguageText(27, 149, "Discount")
+                    textLeft = GetLanguageText(LANG_SESSION_MAIN, 149, "Discount")
                     textPrice = Format$(saleModeSummary(saleModeIndex).SummaryDiscount, clsUtilDataForBackOffice.StringFormat_Price)
                     InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, textLeft, textPrice, "", False)
 
@@ -296,16 +296,16 @@ Partial Module SessionReportModule
 
                 Dim sumPrice As Decimal = TempSummary.SummaryPrice
                 If TempSummary.SummaryDiscount <> 0D Then
-                    textLeft = GetLanguageText(27, 134, "Sub Total")
+                    textLeft = GetLanguageText(LANG_SESSION_MAIN, 134, "Sub Total")
                     textPrice = Format$(sumPrice, clsUtilDataForBackOffice.StringFormat_Price)
                     InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, textLeft, textPrice, "", False)
 
-                    textLeft = GetLanguageText(27, 149, "Discount")
+                    textLeft = GetLanguageText(LANG_SESSION_MAIN, 149, "Discount")
                     textPrice = Format$(TempSummary.SummaryDiscount, clsUtilDataForBackOffice.StringFormat_Price)
                     InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, textLeft, textPrice, "", False)
                     sumPrice = sumPrice - TempSummary.SummaryDiscount
                 End If
-                textLeft = GetLanguageText(27, 75, "Sale Total : ")
+                textLeft = GetLanguageText(LANG_SESSION_MAIN, 75, "Sale Total : ")
                 textAmount = Format$(TempSummary.SummaryAmount, clsUtilDataForBackOffice.StringFormat_Amount)
                 textPrice = Format$(sumPrice, clsUtilDataForBackOffice.StringFormat_Price)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, textLeft, textPrice, textAmount, True)
@@ -319,7 +319,7 @@ Partial Module SessionReportModule
     ''' </summary>
     Private Sub InsertProductGroupSummaryForAllSaleMode(ByVal dbUtil As CDBUtil, ByVal conn As MySqlConnection, ByVal currentShopID As Integer, _
                                                         ByVal dtGroupSummary As DataTable, ByRef reportList As List(Of FrontReportForBackOffice_Data))
-        Dim listSumma As New List(Of SessionProductGroupSummary)
+        Dim groupSummaryList As New List(Of SessionProductGroupSummary)
         ' Only rows for currentShopID are used. The filter is built as text, so currentShopID must
         ' be a plain integer.
         Dim rowGroupSum() As DataRow = dtGroupSummary.Select("ShopID = " & currentShopID)
@@ -341,27 +341,27 @@ Partial Module SessionReportModule
             '//Insert product group temp vao trong list
             For cnt As Integer = 0 To rowGroupSum.Length - 1
                 ' Each row is passed with its GroupID, so the printed lines are the groups that
-                ' listSumma holds after every sale mode's rows have gone through
+                ' groupSummaryList holds after every sale mode's rows have gone through
                 ' UpdateProductGroupSummaryInList.
-                SessionProductGroupSummary.UpdateProductGroupSummaryInList(listSumma, CInt(rowGroupSum(cnt)("GroupID")), CStr(rowGroupSum(cnt)("GroupName")), CDec(rowGroupSum(cnt)("TotalAmount")), CDec(rowGroupSum(cnt)("TotalSalePrice")))
+                SessionProductGroupSummary.UpdateProductGroupSummaryInList(groupSummaryList, CInt(rowGroupSum(cnt)("GroupID")), CStr(rowGroupSum(cnt)("GroupName")), CDec(rowGroupSum(cnt)("TotalAmount")), CDec(rowGroupSum(cnt)("TotalSalePrice")))
             Next
 
             '//add product group summary into list
             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
             Dim textLeft As String
-            textLeft = GetLanguageText(27, 143, "สรุปการขาย")
+            textLeft = GetLanguageText(LANG_SESSION_MAIN, 143, "สรุปการขาย")
             ' The heading and every group line are printed even when all groups are zero. Only the
             ' total line below checks for zero.
             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, textLeft, "", "", False)
 
             Dim tempSummary As New SessionSummary
-            For Each group As SessionProductGroupSummary In listSumma
+            For Each group As SessionProductGroupSummary In groupSummaryList
                 textLeft = group.ProductGroupName
                 Dim textAmount As String = Format$(group.SummaryAmount, clsUtilDataForBackOffice.StringFormat_Amount)
                 Dim textPrice As String = Format$(group.SummaryPrice, clsUtilDataForBackOffice.StringFormat_Price)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, textLeft, textPrice, textAmount, False)
 
-                ' The total is summed from listSumma, not from the raw rows, so it matches the
+                ' The total is summed from groupSummaryList, not from the raw rows, so it matches the
                 ' group lines printed above it.
                 With tempSummary
                     .SummaryAmount += group.SummaryAmount
@@ -369,7 +369,7 @@ Partial Module SessionReportModule
                 End With
             Next
             If tempSummary.SummaryAmount <> 0D Or tempSummary.SummaryPrice <> 0D Then
-                textLeft = GetLanguageText(27, 75, "Sale Total : ")
+                textLeft = GetLanguageText(LANG_SESSION_MAIN, 75, "Sale Total : ")
                 Dim textAmount As String = Format$(tempSummary.SummaryAmount, clsUtilDataForBackOffice.StringFormat_Amount)
                 Dim textPrice As String = Format$(tempSummary.SummaryPrice, clsUtilDataForBackOffice.StringFormat_Price)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, textLeft, textPrice, textAmount, True)
@@ -385,28 +385,28 @@ Partial Module SessionReportModule
         If isSummaryText = True Then
             Select Case saleMode
                 Case 0
-                    Return GetLanguageText(27, 86, "Total : ")
+                    Return GetLanguageText(LANG_SESSION_MAIN, 86, "Total : ")
                 Case 1
-                    Return GetLanguageText(27, 87, "Total Dine In : ")
+                    Return GetLanguageText(LANG_SESSION_MAIN, 87, "Total Dine In : ")
                 Case 2
-                    Return GetLanguageText(27, 88, "Total Take Away : ")
+                    Return GetLanguageText(LANG_SESSION_MAIN, 88, "Total Take Away : ")
                 Case 3
-                    Return GetLanguageText(27, 89, "Total Delivery : ")
+                    Return GetLanguageText(LANG_SESSION_MAIN, 89, "Total Delivery : ")
                 Case 4
-                    Return GetLanguageText(27, 90, "มัดจำทั้งหมด : ")
+                    Return GetLanguageText(LANG_SESSION_MAIN, 90, "มัดจำทั้งหมด : ")
                 Case Else
                     Return ""
             End Select
         End If
         Select Case saleMode
             Case 1
-                Return GetLanguageText(27, 10, "Dine In : ")
+                Return GetLanguageText(LANG_SESSION_MAIN, 10, "Dine In : ")
             Case 2
-                Return GetLanguageText(27, 11, "Take Away")
+                Return GetLanguageText(LANG_SESSION_MAIN, 11, "Take Away")
             Case 3
-                Return GetLanguageText(27, 12, "Delivery")
+                Return GetLanguageText(LANG_SESSION_MAIN, 12, "Delivery")
             Case 4
-                Return GetLanguageText(27, 13, "มัดจำ")
+                Return GetLanguageText(LANG_SESSION_MAIN, 13, "มัดจำ")
             Case Else
                 Return ""
         End Select

@@ -47,14 +47,14 @@ Partial Module SessionReportModule
         Dim strViewSummaryReceiptStatus As String
         Select Case viewAccountType
             Case ViewReceiptAccountType.AccountB
-                strViewSummaryReceiptStatus = CStr(4)
+                strViewSummaryReceiptStatus = "4"
 
                 If POS2ReceiptAccountType = 2 Then 'If clone then show clone
                     isCloneTransaction = True
                 End If
 
             Case ViewReceiptAccountType.AccountA
-                strViewSummaryReceiptStatus = CStr(8)
+                strViewSummaryReceiptStatus = "8"
             Case Else
                 strViewSummaryReceiptStatus = ""
         End Select
@@ -76,7 +76,7 @@ Partial Module SessionReportModule
             ' display at the stock-only and redeem queries. Value 1 enables the department and
             ' product breakdowns further down. Any other non-zero value turns the summary on with
             ' neither of those.
-            If POSShopProperty("PrintStockOnlyInSession") <> 0 Then
+            If POSShopProperty("PrintStockOnlyInSession") <> STOCKONLYINSESSSION_NOTDISPLAY Then
                 hasStockOnlySummary = True
             Else
                 hasStockOnlySummary = False
@@ -95,29 +95,29 @@ Partial Module SessionReportModule
         Select Case viewSaleAndStockOnlyType
             Case DisplaySaleAndStockOnlyType.CombineSaleAndStockOnlyTransaction
                 viewCashOutStatus = "- 99"
-                statusForSaleInSession = CStr(2) & ", " & CStr(11)
-                statusForStockOutInSession = CStr(5) & ", " & CStr(8) & ", " & CStr(12) & ", " & CStr(13)
+                statusForSaleInSession = "2, 11"
+                statusForStockOutInSession = "5, 8, 12, 13"
             Case DisplaySaleAndStockOnlyType.OnlySaleTransaction
                 viewCashOutStatus = "-99"
-                statusForSaleInSession = CStr(2)
-                statusForStockOutInSession = CStr(5) & ", " & CStr(8)
+                statusForSaleInSession = "2"
+                statusForStockOutInSession = "5, 8"
             Case DisplaySaleAndStockOnlyType.OnlyStockOnlyTransaction
                 viewCashOutStatus = "-99"
-                statusForSaleInSession = CStr(11)
-                statusForStockOutInSession = CStr(12) & ", " & CStr(13)
+                statusForSaleInSession = "11"
+                statusForStockOutInSession = "12, 13"
             Case Else
-                viewCashOutStatus = CStr(11)
-                statusForSaleInSession = CStr(2)
-                statusForStockOutInSession = CStr(5) & ", " & CStr(8)
+                viewCashOutStatus = "11"
+                statusForSaleInSession = "2"
+                statusForStockOutInSession = "5, 8"
         End Select
 
         ' "1, 3, 2" is used only by the deposit query and the cash drawer step. Detail queries use
         ' "1, 5".
-        Dim viewPaySummaryReceiptStatus As String = CStr(1) & ", " & CStr(3) & ", " & CStr(2)
+        Dim viewPaySummaryReceiptStatus As String = "1, 3, 2"
         'Viewstatus for summary of paytype
         '-----------------------------------------------------------------------!
 
-        Dim viewPayDetailReceiptStatus As String = CStr(1) & ", " & CStr(5)
+        Dim viewPayDetailReceiptStatus As String = "1, 5"
 
         'View Sale Detail
         ' Create datatable of product detail in the selected session
@@ -180,7 +180,7 @@ Partial Module SessionReportModule
             ' Only reached when the read in the Try above succeeded. Value 2 uses the all-product
             ' query with mode 1. Every other non-zero value uses the sale summary query with mode
             ' 2.
-            If POSShopProperty("PrintStockOnlyInSession") = 2 Then
+            If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYALLPRODUCT Then
                 dtSessionStockOnlySummary = GetSaleAllProductSummaryDisplayInSession(dbUtil, _
                                                                                      conn, _
                                                                                      POSComputerID, _
@@ -238,7 +238,7 @@ Partial Module SessionReportModule
         If POSHasRedeemPoint = True Then
             ' Value 2 passes True as the sixth argument. This read is not guarded by a Try and
             ' runs whenever POSHasRedeemPoint is True.
-            If POSShopProperty("PrintStockOnlyInSession") = 2 Then
+            If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYALLPRODUCT Then
                 dtSessionRedeemSummary = GetRedeemSummaryInSession(dbUtil, _
                                                                    conn, _
                                                                    POSComputerID, _
@@ -268,12 +268,12 @@ Partial Module SessionReportModule
         If POSHasCashOutFeature = True Then
             ' Example: NormalMode with the current or previous session view gives "4, 3, 5". Every
             ' other case gives "4, 3".
-            Dim cashoutstatus As String = CStr(4) & ", " & CStr(3)
+            Dim cashoutstatus As String = "4, 3"
 
             If sessionFormatTypeInForm = SessionReportGlobal.SessionFormatType.NormalMode Then
                 Select Case displayType
                     Case SessionReportGlobal.DisplaySessionType.CurrentSession, SessionReportGlobal.DisplaySessionType.CompleteSession
-                        cashoutstatus = cashoutstatus & ", " & CStr(5)
+                        cashoutstatus = cashoutstatus & ", 5"
                 End Select
             End If
 
@@ -553,7 +553,7 @@ Partial Module SessionReportModule
                 dtSessionStockOnlyProduct = New DataTable
                 dtSessionStockOnlyProductFromGroup = New DataTable
                 If dtSessionStockOnlySummary.Rows.Count <> 0 Then
-                    If POSShopProperty("PrintStockOnlyInSession") = 1 Then
+                    If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYBYDEFAULTSETTING Then
                         dtSessionStockOnlyDept = GetSaleDeptSummaryInSession(dbUtil, _
                                                                              conn, _
                                                                              POSComputerID, _
@@ -600,7 +600,7 @@ Partial Module SessionReportModule
                 dtSessionRedeemProductFromGroup = New DataTable
                 If dtSessionRedeemSummary.Rows.Count <> 0 Then
 
-                    If POSShopProperty("PrintStockOnlyInSession") = 1 Then
+                    If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYBYDEFAULTSETTING Then
                         dtSessionRedeemDept = GetRedeemDeptSummaryInSession(dbUtil, conn, POSComputerID, statusForSaleInSession, GetCurrentLangIDForProductGroupName(), GetCurrentLangIDForProductDeptName)
 
                         dtSessionRedeemProduct = GetRedeemProductSummaryInSession(dbUtil, conn, POSComputerID, statusForSaleInSession, GetCurrentLangIDForProductGroupName(), GetCurrentLangIDForProductDeptName(), GetCurrentLangIDForProductName)

@@ -23,7 +23,7 @@ Partial Module SessionReportModule
             Dim sPriceText As String
             Dim sAmountText As String
 
-            sText = GetLanguageText(27, 9, "สรุปยอดขายของอื่น ๆ (นอกรายการ)")
+            sText = GetLanguageText(LANG_SESSION_MAIN, 9, "สรุปยอดขายของอื่น ๆ (นอกรายการ)")
             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, sText, "", "", True)
 
             ' When detail is off, each row prints as one summary line per sale mode. A discount
@@ -39,7 +39,7 @@ Partial Module SessionReportModule
                     If IsDBNull(dtSummarySessionOther.Rows(i)("SalePrice")) = True Then dtSummarySessionOther.Rows(i)("SalePrice") = 0
 
                     sText = ReturnSaleModeText(dtSummarySessionOther.Rows(i)("SaleMode"), False)
-                    sText &= " " & GetLanguageText(27, 14, "อื่น ๆ")
+                    sText &= " " & GetLanguageText(LANG_SESSION_MAIN, 14, "อื่น ๆ")
 
                     sPriceText = Format(dtSummarySessionOther.Rows(i)("TotalSalePrice"), StringFormat_Price)
                     sAmountText = Format(dtSummarySessionOther.Rows(i)("TotalAmount"), StringFormat_Amount)
@@ -49,7 +49,7 @@ Partial Module SessionReportModule
                     ' a discount of 20.
                     dclDiscount = CDec(dtSummarySessionOther.Rows(i)("TotalSalePrice") - dtSummarySessionOther.Rows(i)("SalePrice"))
                     If dclDiscount <> 0 Then
-                        sText = GetLanguageText(27, 149, "Discount")
+                        sText = GetLanguageText(LANG_SESSION_MAIN, 149, "Discount")
                         sPriceText = Format(dclDiscount, StringFormat_Price)
                         InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sText, sPriceText, "", False)
                     End If
@@ -89,11 +89,11 @@ Partial Module SessionReportModule
 
                         'Print Group Summary each sale mode
                         If dclDiscount <> 0 Then
-                            sText = GetLanguageText(27, 149, "Discount")
+                            sText = GetLanguageText(LANG_SESSION_MAIN, 149, "Discount")
                             sPriceText = Format(dclDiscount, StringFormat_Price)
                             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sText, sPriceText, "", False)
                         End If
-                        sText = GetLanguageText(27, 86, "Total : ")
+                        sText = GetLanguageText(LANG_SESSION_MAIN, 86, "Total : ")
                         sAmountText = Format(dclSummaryAmount, StringFormat_Amount)
                         ' The total line shows the sale mode's net price. For rows with
                         ' TotalSalePrice 100 and 50 and SalePrice 90 and 50, the discount is 10
@@ -120,7 +120,7 @@ Partial Module SessionReportModule
                     If lastSaleMode <> dtSummarySessionOther.Rows(i).Item("SaleMode") Then
 
                         sText = ReturnSaleModeText(dtSummarySessionOther.Rows(i).Item("SaleMode"), False)
-                        sText &= " " & GetLanguageText(27, 14, "อื่น ๆ")
+                        sText &= " " & GetLanguageText(LANG_SESSION_MAIN, 14, "อื่น ๆ")
 
                         InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, sText, "", "", False)
 
@@ -281,7 +281,7 @@ Partial Module SessionReportModule
 
         Dim lastSaleMode As Integer
 
-        sText = GetLanguageText(27, 91, "สรุปสินค้าตามกลุ่ม")
+        sText = GetLanguageText(LANG_SESSION_MAIN, 91, "สรุปสินค้าตามกลุ่ม")
         InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, sText, "", "", False)
 
         ' lastSaleMode starts at -1. If the first row has SaleMode -1, no header is printed for
@@ -333,12 +333,12 @@ Partial Module SessionReportModule
 
             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
 
-            sText = GetLanguageText(27, 106, "Cash In/Out")
+            sText = GetLanguageText(LANG_SESSION_MAIN, 106, "Cash In/Out")
             InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sText, "", "", False)
 
             ' When program property 74 is 99, one total line is printed. Any other value prints
             ' one line per row.
-            If GetProgramPropertyValue(POSProgramPropertyList, 74, 0) = 99 Then
+            If GetProgramPropertyValue(POSProgramPropertyList, 74, 0) = SESSIONFORM_NOTPRINTREPORT Then
                 'Print Cash In/Out แบบสรุป
 
                 dclTotalCashinBill = 0
@@ -356,7 +356,7 @@ Partial Module SessionReportModule
                     dclTotalCashinBill += dtSessionCashInOut.Rows(l)("CashOutAmount")
                 Next l
 
-                sText = GetLanguageText(27, 107, "Cash In/Out ทั้งหมด")
+                sText = GetLanguageText(LANG_SESSION_MAIN, 107, "Cash In/Out ทั้งหมด")
                 sAmountText = Format(dclTotalCashinBill, StringFormat_Amount)
                 sPriceText = Format(dclTotalCashInOut, StringFormat_Price)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, sText, sPriceText, sAmountText, False)
@@ -393,7 +393,7 @@ Partial Module SessionReportModule
 
                 Next l
 
-                sText = GetLanguageText(27, 107, "Cash In/Out ทั้งหมด")
+                sText = GetLanguageText(LANG_SESSION_MAIN, 107, "Cash In/Out ทั้งหมด")
                 sPriceText = Format(dclTotalCashInOut, StringFormat_Price)
                 InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, sText, sPriceText, "", False)
             End If

@@ -14,14 +14,10 @@ Partial Module SessionReportModule
     ''' dtSessionTransSummary and dtCurrentCustomerInSession must each hold at least one row.
     ''' </summary>
     Friend Sub PrepareSessionListForThisSession(ByVal dbUtil As CDBUtil, ByVal conn As MySqlConnection, ByVal viewByStaff As Data_StaffDetail, ByVal sessionStaff As Data_StaffDetail, ByVal viewAccountType As ViewReceiptAccountType, ByVal displayType As DisplaySessionType, ByVal saleStockOnlyType As DisplaySaleAndStockOnlyType, ByRef sessionReportList As List(Of FrontReportForBackOffice_Data))
-NotHaveAnySession:
-        Dim displaySumProductType As Integer = SessionFormForDisplay(displayType)
+        Dim sessionForm As Integer = SessionFormForDisplay(displayType)
         sessionReportList = New List(Of FrontReportForBackOffice_Data)
         ' With no session rows, the list is left empty with no header or footer.
         If dtSessionDetail.Rows.Count = 0 Then GoTo EndOfSub
-        Dim itemCodeLength As Integer = 0
-        Dim itemNameLength As Integer = 0
-        Dim amountLength As Integer = 0
 
         Call InsertSessionHeaderAndReceiptNumberIntoList(dbUtil, conn, viewByStaff, sessionStaff, viewAccountType, displayType, saleStockOnlyType, sessionReportList)
 
@@ -36,7 +32,6 @@ NotHaveAnySession:
         ' and then SaleMode. Unsorted rows would repeat shop or sale-mode headers and split their
         ' sums.
         For i = 0 To dtSummarySession.Rows.Count - 1
-StartOfShopProcess:
             If previousShopID <> dtSummarySession.Rows(i)("ShopID") Then
                 If previousShopID <> -100 Then
                     Dim printItemCode As Boolean
@@ -133,18 +128,18 @@ StartOfShopProcess:
             Call InsertSessionOtherProductDetail(dbUtil, conn, totalSale, sessionReportList)
         End If
 
-        If displaySumProductType = 2 Then
+        If sessionForm = SESSIONFORM_TELRALIX Then
             Call InsertSessionSummaryGroupForTelralix(dbUtil, conn, sessionReportList)
         End If
 
         Dim dataDisplayType As String
         Select Case displayType
             Case DisplaySessionType.EndDay
-                dataDisplayType = GetLanguageText(27, 15, "Daily Summary")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 15, "Daily Summary")
             Case DisplaySessionType.EndTerminalDay
-                dataDisplayType = GetLanguageText(27, 16, "End Day")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 16, "End Day")
             Case Else
-                dataDisplayType = GetLanguageText(27, 17, "Shift Close")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 17, "Shift Close")
         End Select
 
         If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
@@ -180,7 +175,7 @@ StartOfShopProcess:
             Next
             If addPriceOther > 0 Then
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                    dataDisplayType = GetLanguageText(27, 18, "อื่น ๆ (นอกรายการ)")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 18, "อื่น ๆ (นอกรายการ)")
                     dataAmount = Format(addPriceOther, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
@@ -255,16 +250,16 @@ StartOfShopProcess:
         totalDiscount += OtherTransactionPercentDiscount
 
         If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-            dataDisplayType = GetLanguageText(27, 149, "Discount")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 149, "Discount")
             dataAmount = Format(totalDiscount, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
-            dataDisplayType = GetLanguageText(27, 134, "Sub Total")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 134, "Sub Total")
             dataAmount = Format(totalSale, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
         End If
         Dim serviceCharge As Decimal = Nothing
-        Dim tempDecimal As String
+        Dim dataCount As String
         Dim otherExcludeVAT As Decimal
 
         ' When DisplayReceiptVATableType is 2, service charge and other income are shown without
@@ -275,7 +270,7 @@ StartOfShopProcess:
             If Not IsDBNull(dtSessionTransSummary.Rows(0)("ServiceCharge")) Then serviceCharge = dtSessionTransSummary.Rows(0)("ServiceCharge")
             If serviceCharge > 0 Then
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                    dataDisplayType = GetLanguageText(27, 25, "Service charge")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 25, "Service charge")
                     dataAmount = Format(serviceCharge, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
@@ -290,9 +285,9 @@ StartOfShopProcess:
                 If IsDBNull(dtSessionOtherIncome.Rows(i)("DisplayName")) Then dtSessionOtherIncome.Rows(i)("DisplayName") = ""
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
                     dataDisplayType = dtSessionOtherIncome.Rows(i)("DisplayName")
-                    tempDecimal = Format(dtSessionOtherIncome.Rows(i)("IncomeCount"), StringFormat_Amount)
+                    dataCount = Format(dtSessionOtherIncome.Rows(i)("IncomeCount"), StringFormat_Amount)
                     dataAmount = Format(dtSessionOtherIncome.Rows(i)("Income"), StringFormat_Price)
-                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                 End If
                 ' Income and IncomeVAT are added without a null check, so these columns must be
                 ' non-null for every row.
@@ -310,7 +305,7 @@ StartOfShopProcess:
 
             If otherExcludeVAT > 0 Then
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                    dataDisplayType = GetLanguageText(27, 26, "Exclude VAT")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 26, "Exclude VAT")
                     dataAmount = Format(otherExcludeVAT, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
@@ -321,7 +316,7 @@ StartOfShopProcess:
             If Not IsDBNull(dtSessionTransSummary.Rows(0)("ServiceChargeVAT")) Then serviceCharge += dtSessionTransSummary.Rows(0)("ServiceChargeVAT")
             If serviceCharge > 0 Then
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                    dataDisplayType = GetLanguageText(27, 25, "Service charge")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 25, "Service charge")
                     dataAmount = Format(serviceCharge, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
@@ -334,9 +329,9 @@ StartOfShopProcess:
                 If IsDBNull(dtSessionOtherIncome.Rows(i)("DisplayName")) Then dtSessionOtherIncome.Rows(i)("DisplayName") = ""
                 If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
                     dataDisplayType = dtSessionOtherIncome.Rows(i)("DisplayName")
-                    tempDecimal = Format(dtSessionOtherIncome.Rows(i)("IncomeCount"), StringFormat_Amount)
+                    dataCount = Format(dtSessionOtherIncome.Rows(i)("IncomeCount"), StringFormat_Amount)
                     dataAmount = Format(dtSessionOtherIncome.Rows(i)("Income") + dtSessionOtherIncome.Rows(i)("IncomeVAT"), StringFormat_Price)
-                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                 End If
                 otherIncome += dtSessionOtherIncome.Rows(i)("Income")
                 otherIncomeVAT += dtSessionOtherIncome.Rows(i)("IncomeVAT")
@@ -348,7 +343,7 @@ StartOfShopProcess:
                 If dtSessionTransSummary.Rows(0)("ExcludeVAT") > 0 Then
                     otherExcludeVAT = dtSessionTransSummary.Rows(0)("ExcludeVAT")
                     If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                        dataDisplayType = GetLanguageText(27, 26, "Exclude VAT")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 26, "Exclude VAT")
                         dataAmount = Format(otherExcludeVAT, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     End If
@@ -364,7 +359,7 @@ StartOfShopProcess:
 
         If Not otherExcludeVAT = 0 Then
             If Not _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.NotPrintPaymentDetailAndShopSummary Then
-                dataDisplayType = GetLanguageText(27, 152, "Exempt VAT")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 152, "Exempt VAT")
                 dataAmount = Format(-otherExcludeVAT, StringFormat_Price)
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
             End If
@@ -375,7 +370,7 @@ StartOfShopProcess:
         ' are suppressed.
         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
 
-        dataDisplayType = GetLanguageText(27, 27, "Total Sale")
+        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 27, "Total Sale")
         dataAmount = Format(totalSale, StringFormat_Price)
         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
@@ -388,10 +383,10 @@ StartOfShopProcess:
         ' printed as a rounding line, followed by the paid total. Example: computed 1289.10 and
         ' paid 1289.25 print 0.15 and 1289.25.
         If Not totalSale = totalPayPrice Then
-            dataDisplayType = GetLanguageText(27, 28, "ยอดจากการปัดเศษ")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 28, "ยอดจากการปัดเศษ")
             dataAmount = Format(totalPayPrice - totalSale, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
-            dataDisplayType = GetLanguageText(27, 29, "ยอดรวมทั้งหมด")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 29, "ยอดรวมทั้งหมด")
             dataAmount = Format(totalPayPrice, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
         End If
@@ -405,11 +400,11 @@ StartOfShopProcess:
             If IsDBNull(dtSessionTransSummary.Rows(0)("TransactionVATable")) Then dtSessionTransSummary.Rows(0)("TransactionVATable") = 0
 
             otherExcludeVAT = dtSessionTransSummary.Rows(0)("TransactionVATable") - dtSessionTransSummary.Rows(0)("TransactionVAT")
-            dataDisplayType = GetLanguageText(27, 30, "Sale Before VAT")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 30, "Sale Before VAT")
             dataAmount = Format(otherExcludeVAT, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
-            dataDisplayType = GetLanguageText(27, 31, "Total VAT")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 31, "Total VAT")
             dataAmount = Format(dtSessionTransSummary.Rows(0)("TransactionVAT"), StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
         End If
@@ -424,7 +419,7 @@ StartOfShopProcess:
         If Not payByDeposit = 0 Then
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
 
-            dataDisplayType = GetLanguageText(27, 32, "รับเงินจากการมัดจำ")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 32, "รับเงินจากการมัดจำ")
             dataAmount = Format(payByDeposit, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
         End If
@@ -437,7 +432,7 @@ StartOfShopProcess:
         If Not payByOldCredit = 0 Then
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
 
-            dataDisplayType = GetLanguageText(27, 33, "รับเงินจากการจ่ายเงินที่ค้างชำระ")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 33, "รับเงินจากการจ่ายเงินที่ค้างชำระ")
             dataAmount = Format(payByOldCredit, StringFormat_Price)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
         End If
@@ -449,24 +444,24 @@ StartOfShopProcess:
             Call InsertCashInOutInSession(dbUtil, conn, dtSessionCashOut, cashOutInPeriod, sessionReportList)
         End If
 
-        Call InsertDiscountByPromotionInList(dbUtil, conn, displaySumProductType, sessionReportList)
+        Call InsertDiscountByPromotionInList(dbUtil, conn, sessionForm, sessionReportList)
         ' This section requires SkipPrintPaymentType.Print exactly. The earlier sections only
         ' excluded NotPrintPaymentDetailAndShopSummary, so other skip values keep the summary but
         ' drop the payment lists.
         If _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.Print Then
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-            dataDisplayType = GetLanguageText(27, 36, "วิธีการจ่ายเงิน")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 36, "วิธีการจ่ายเงิน")
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", True)
 
             For i = 0 To dtSessionPayType.Rows.Count - 1
                 ' Two type IDs get fixed labels. Every other type uses its PayTypeName column.
                 Select Case dtSessionPayType.Rows(i)("TypeID")
                     Case 1004
-                        dataDisplayType = GetLanguageText(27, 37, "ยอดจากมัดจำครั้งก่อน")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 37, "ยอดจากมัดจำครั้งก่อน")
                     Case 1100
-                        dataDisplayType = GetLanguageText(27, 38, "จ่ายด้วย") & " PTT Blue Card"
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 38, "จ่ายด้วย") & " PTT Blue Card"
                     Case Else
-                        dataDisplayType = GetLanguageText(27, 38, "จ่ายด้วย") & " " & dtSessionPayType.Rows(i)("PayTypeName")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 38, "จ่ายด้วย") & " " & dtSessionPayType.Rows(i)("PayTypeName")
                 End Select
 
                 dataAmount = Format(dtSessionPayType.Rows(i)("TotalPayPrice"), StringFormat_Price)
@@ -475,8 +470,8 @@ StartOfShopProcess:
                 If _sessionFormat.NoReceiptPerPayment = False Then
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 Else
-                    tempDecimal = Format(dtSessionPayType.Rows(i)("NoOfPay"), StringFormat_Amount)
-                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                    dataCount = Format(dtSessionPayType.Rows(i)("NoOfPay"), StringFormat_Amount)
+                    Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                 End If
 
                 ' Cash detail by paid staff needs both TypeID 1 and the format flag. TypeID 2
@@ -492,16 +487,16 @@ StartOfShopProcess:
             Next
 
             If dtSessionDepositTransaction.Rows.Count > 0 Then
-                dataDisplayType = GetLanguageText(27, 39, "เงินที่มาจากการมัดจำ")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 39, "เงินที่มาจากการมัดจำ")
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", True)
                 For i = 0 To dtSessionDepositTransaction.Rows.Count - 1
-                    dataDisplayType = GetLanguageText(27, 38, "จ่ายด้วย") & " " & dtSessionDepositTransaction.Rows(i)("PayTypeName")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 38, "จ่ายด้วย") & " " & dtSessionDepositTransaction.Rows(i)("PayTypeName")
                     dataAmount = Format(dtSessionDepositTransaction.Rows(i)("TotalPayPrice"), StringFormat_Price)
                     If _sessionFormat.NoReceiptPerPayment = False Then
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     Else
-                        tempDecimal = Format(dtSessionDepositTransaction.Rows(i)("NoOfPay"), StringFormat_Amount)
-                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                        dataCount = Format(dtSessionDepositTransaction.Rows(i)("NoOfPay"), StringFormat_Amount)
+                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                     End If
                 Next
             End If
@@ -509,16 +504,16 @@ StartOfShopProcess:
 
         If _sessionFormat.SkipPrintPaymentAndSummaryType = SessionFormat_Data.SkipPrintPaymentType.Print Then
             If dtSessionPayByCM.Rows.Count > 0 Then
-                dataDisplayType = GetLanguageText(27, 42, "วิธีการจ่ายเงินที่ค้างชำระ")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 42, "วิธีการจ่ายเงินที่ค้างชำระ")
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", True)
                 For i = 0 To dtSessionPayByCM.Rows.Count - 1
-                    dataDisplayType = GetLanguageText(27, 38, "จ่ายด้วย") & " " & dtSessionPayByCM.Rows(i)("PayTypeName")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 38, "จ่ายด้วย") & " " & dtSessionPayByCM.Rows(i)("PayTypeName")
                     dataAmount = Format(dtSessionPayByCM.Rows(i)("TotalPayPrice"), StringFormat_Price)
                     If _sessionFormat.NoReceiptPerPayment = False Then
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     Else
-                        tempDecimal = Format(dtSessionPayByCM.Rows(i)("NoOfPay"), StringFormat_Amount)
-                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                        dataCount = Format(dtSessionPayByCM.Rows(i)("NoOfPay"), StringFormat_Amount)
+                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                     End If
                 Next
             End If
@@ -527,7 +522,7 @@ StartOfShopProcess:
             Call InsertCurrencyExchangeInSession(dbUtil, conn, sessionReportList)
         End If
 
-        If dtStockOnlyDetail.Rows.Count > 0 And displaySumProductType = 7 Then
+        If dtStockOnlyDetail.Rows.Count > 0 And sessionForm = SESSIONFORM_MELDEMEX Then
             Call InsertSessionStockOnlySummary(dbUtil, conn, summarySale, sessionReportList)
         End If
 
@@ -572,19 +567,19 @@ StartOfShopProcess:
             ' computer name.
             For Each cashDetail As CashInDrawerInSession_Data In cashInDrawerDetailList
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-                dataDisplayType = GetLanguageText(27, 43, "สรุปเงินในลิ้นชัก")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 43, "สรุปเงินในลิ้นชัก")
                 If cashInDrawerDetailList.Count > 0 Then
                     dataDisplayType &= " : " & cashDetail.ComputerName
                 End If
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, "", "", False)
 
                 If cashDetail.OpenAmount > 0 Then
-                    dataDisplayType = GetLanguageText(27, 44, "เงินเริ่มต้นตอนเปิดรอบ")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 44, "เงินเริ่มต้นตอนเปิดรอบ")
                     dataAmount = Format(cashDetail.OpenAmount, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
 
-                dataDisplayType = GetLanguageText(27, 45, "เงินสด")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 45, "เงินสด")
                 dataAmount = Format(cashDetail.PayByCash, StringFormat_Price)
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
@@ -593,34 +588,34 @@ StartOfShopProcess:
                 For j = 0 To POSShopSaleModeProperty.Rows.Count - 1
                     Select Case POSShopSaleModeProperty.Rows(j)("SaleMode")
                         Case 4
-                            dataDisplayType = GetLanguageText(27, 46, "เงินสดจากการมัดจำ")
+                            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 46, "เงินสดจากการมัดจำ")
                             dataAmount = Format(cashDetail.CashFromDeposit, StringFormat_Price)
                             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     End Select
                 Next
 
                 If Not cashDetail.CashFromCreditMoney = 0 Then
-                    dataDisplayType = GetLanguageText(27, 47, "เงินสดจากการจ่ายค้างชำระ")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 47, "เงินสดจากการจ่ายค้างชำระ")
                     dataAmount = Format(cashDetail.CashFromCreditMoney, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
                 If POSHasCashOutFeature And dtSessionCashOut.Rows.Count > 0 Then
-                    dataDisplayType = GetLanguageText(27, 48, "Cash In/Out")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 48, "Cash In/Out")
                     dataAmount = Format(cashDetail.CashInOutAmount, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                 End If
-                dataDisplayType = GetLanguageText(27, 49, "เงินทั้งหมดในลิ้นชัก")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 49, "เงินทั้งหมดในลิ้นชัก")
                 dataAmount = Format(cashDetail.TotalCashInDrawer, StringFormat_Price)
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
                 ' The close amount prints whenever diff printing is on. Short/Over is added when
                 ' it is non-zero, or always in PrintDiffAmountAndAlwaysPrintShortOver mode.
                 If Not printDiffAmountTypeData = PrintDiffAmountType.NoPrintDiffAmount Then
-                    dataDisplayType = GetLanguageText(27, 50, "จำนวนเงินตอนปิดรอบ")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 50, "จำนวนเงินตอนปิดรอบ")
                     dataAmount = Format(cashDetail.CloseAmount, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     If (Not cashDetail.ShortOverAmount = 0) Or printDiffAmountTypeData = PrintDiffAmountType.PrintDiffAmountAndAlwaysPrintShortOver Then
-                        dataDisplayType = GetLanguageText(27, 51, "Short/Over")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 51, "Short/Over")
                         dataAmount = Format(cashDetail.ShortOverAmount, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     End If
@@ -632,27 +627,27 @@ StartOfShopProcess:
                 If POSHasCashOutFeature And dtSessionCashOut.Rows.Count > 0 Then
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
                     totalCash = 0
-                    dataDisplayType = GetLanguageText(27, 52, "สรุปยอดเงินสด")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 52, "สรุปยอดเงินสด")
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, "", "", False)
 
-                    dataDisplayType = GetLanguageText(27, 53, "เงินสด")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 53, "เงินสด")
                     dataAmount = Format(cashDetail.PayByCash, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     totalCash += cashDetail.PayByCash
 
                     If Not cashDetail.CashFromCreditMoney = 0 Then
-                        dataDisplayType = GetLanguageText(27, 54, "เงินสดจากการจ่ายค้างชำระ")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 54, "เงินสดจากการจ่ายค้างชำระ")
                         dataAmount = Format(cashDetail.CashFromCreditMoney, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                         totalCash += cashDetail.CashFromCreditMoney
                     End If
 
-                    dataDisplayType = GetLanguageText(27, 55, "Cash In/Out")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 55, "Cash In/Out")
                     dataAmount = Format(cashDetail.CashInOutAmount, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     totalCash += cashDetail.CashInOutAmount
 
-                    dataDisplayType = GetLanguageText(27, 56, "ยอดเงินสดทั้งหมด")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 56, "ยอดเงินสดทั้งหมด")
                     dataAmount = Format(totalCash, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", True)
                 End If
@@ -662,12 +657,12 @@ StartOfShopProcess:
 
         Call InsertVoidTransactionDetailAndVoidOrderHistory(dbUtil, conn, sessionReportList)
 
-        If dtStockOnlyDetail.Rows.Count > 0 And displaySumProductType <> 7 Then
+        If dtStockOnlyDetail.Rows.Count > 0 And sessionForm <> SESSIONFORM_MELDEMEX Then
             Call InsertSessionStockOnlySummary(dbUtil, conn, summarySale, sessionReportList)
         End If
 
         If Not dtSessionRedeemSummary.Rows.Count = 0 Then
-            displayString = GetLanguageText(27, 136, "สรุปการแลกแต้ม")
+            displayString = GetLanguageText(LANG_SESSION_MAIN, 136, "สรุปการแลกแต้ม")
 
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, displayString, "", "", True)
@@ -679,19 +674,19 @@ StartOfShopProcess:
                 ' amount, not a price.
                 Select Case dtSessionRedeemSummary.Rows(j)("IsCreateVoucherCoupon")
                     Case 0
-                        If POSShopProperty("PrintStockOnlyInSession") = 2 Then
+                        If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYALLPRODUCT Then
                             dataDisplayType = dtSessionRedeemSummary.Rows(j)("ProductName")
-                            tempDecimal = ""
+                            dataCount = ""
                             dataAmount = Format(dtSessionRedeemSummary.Rows(j)("TotalAmount"), StringFormat_Amount)
-                            Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                            Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                         Else
                             Call InsertSessionSummaryByDeptGroup("GroupID", dtSessionRedeemSummary.Rows(j)("GroupID"), dtSessionRedeemSummary.Rows(j), dtSessionRedeemDept, dtSessionRedeemProduct, dtSessionRedeemProductFromGroup, True, sessionReportList)
                         End If
                     Case 1
                         dataDisplayType = dtSessionRedeemSummary.Rows(j)("GroupName")
-                        tempDecimal = ""
+                        dataCount = ""
                         dataAmount = Format(dtSessionRedeemSummary.Rows(j)("TotalAmount"), StringFormat_Amount)
-                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, tempDecimal, False)
+                        Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, dataDisplayType, dataAmount, dataCount, False)
                 End Select
             Next
         End If
@@ -700,10 +695,10 @@ StartOfShopProcess:
             ' A single bill-detail row prints one total. Several rows print a header and then one
             ' line per sale mode.
             If dtSessionNumberOfBillDetail.Rows.Count = 1 Then
-                dataDisplayType = GetLanguageText(27, 59, "จำนวนใบลองบิลทั้งหมด")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 59, "จำนวนใบลองบิลทั้งหมด")
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, Format(dtSessionNumberOfBillDetail.Rows(0)("TotalBillDetail"), StringFormat_Amount), "", False)
             Else
-                dataDisplayType = GetLanguageText(27, 59, "จำนวนใบลองบิลทั้งหมด")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 59, "จำนวนใบลองบิลทั้งหมด")
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", True)
                 For i = 0 To dtSessionNumberOfBillDetail.Rows.Count - 1
                     dataDisplayType = ReturnSaleModeText(dtSessionNumberOfBillDetail.Rows(i)("SaleMode"), False)
@@ -713,7 +708,7 @@ StartOfShopProcess:
         End If
 
         If Not dtSessionQuestionDetail.Rows.Count = 0 Then
-            Call InsertQuestionDataInList(dbUtil, conn, displaySumProductType, sessionReportList)
+            Call InsertQuestionDataInList(dbUtil, conn, sessionForm, sessionReportList)
         End If
 
         ' From here on, totalSale and totalPayPrice are extended with earlier shifts of the day,
@@ -722,7 +717,7 @@ StartOfShopProcess:
             For i = 0 To dtSummaryPreviousSession.Rows.Count - 1
                 If i = 0 Then
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-                    dataDisplayType = GetLanguageText(27, 60, "ยอดขายของกะอื่นในวันนี้")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 60, "ยอดขายของกะอื่นในวันนี้")
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", True)
                 End If
                 payByOldCredit = dtSummaryPreviousSession.Rows(i)("SalePrice") + dtSummaryPreviousSession.Rows(i)("AdditionalPrice")
@@ -730,13 +725,13 @@ StartOfShopProcess:
                 totalPayPrice += dtSummaryPreviousSession.Rows(i)("PaymentPrice")
 
                 If Not IsDBNull(dtSummaryPreviousSession.Rows(i)("CloseSessionDateTime")) Then
-                    dataDisplayType = GetLanguageText(27, 61, "กะระหว่าง") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("OpenSessionDateTime"), StringFormat_Time, CurrentCultureString) & " " & GetLanguageText(27, 62, "ถึง") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("CloseSessionDateTime"), StringFormat_Time, CurrentCultureString)
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 61, "กะระหว่าง") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("OpenSessionDateTime"), StringFormat_Time, CurrentCultureString) & " " & GetLanguageText(LANG_SESSION_MAIN, 62, "ถึง") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("CloseSessionDateTime"), StringFormat_Time, CurrentCultureString)
                 Else
-                    dataDisplayType = GetLanguageText(27, 63, "กะตั้งแต่") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("OpenSessionDateTime"), StringFormat_Time, CurrentCultureString)
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 63, "กะตั้งแต่") & " " & FormatDateTimeForDisplay(dtSummaryPreviousSession.Rows(i)("OpenSessionDateTime"), StringFormat_Time, CurrentCultureString)
                 End If
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, dataDisplayType, "", "", False)
 
-                dataDisplayType = GetLanguageText(27, 64, "ยอดขายรวมกับเงินเริ่มต้น")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 64, "ยอดขายรวมกับเงินเริ่มต้น")
                 dataAmount = Format(payByOldCredit, StringFormat_Price)
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
@@ -746,7 +741,7 @@ StartOfShopProcess:
                         ' first match per shift is used.
                         If dtPreviousSessionCashOut.Rows(j)("SessionID") = dtSummaryPreviousSession.Rows(i)("SessionID") And dtPreviousSessionCashOut.Rows(j)("ComputerID") = dtSummaryPreviousSession.Rows(i)("SessionComputerID") Then
                             cashOutInPeriod += dtPreviousSessionCashOut.Rows(j)("TotalCashInOut")
-                            dataDisplayType = GetLanguageText(27, 67, "Cash In/Out")
+                            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 67, "Cash In/Out")
                             dataAmount = Format(dtPreviousSessionCashOut.Rows(j)("TotalCashInOut"), StringFormat_Price)
                             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                             Exit For
@@ -760,20 +755,20 @@ StartOfShopProcess:
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
 
-                    dataDisplayType = GetLanguageText(27, 68, "ยอดรวมของกะทั้งหมดของวันนี้")
+                    dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 68, "ยอดรวมของกะทั้งหมดของวันนี้")
                     dataAmount = Format(totalSale, StringFormat_Price)
                     Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
                     If Not totalSale = totalPayPrice Then
-                        dataDisplayType = GetLanguageText(27, 69, "ยอดรวมจากการปัดเศษ")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 69, "ยอดรวมจากการปัดเศษ")
                         dataAmount = Format(totalPayPrice - totalSale, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
-                        dataDisplayType = GetLanguageText(27, 70, "ยอดรวมทั้งหมด")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 70, "ยอดรวมทั้งหมด")
                         dataAmount = Format(totalPayPrice, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     End If
                     If POSHasCashOutFeature And Not cashOutInPeriod = 0 Then
-                        dataDisplayType = GetLanguageText(27, 73, "Cash In/Out ทั้งหมดของวันนี้")
+                        dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 73, "Cash In/Out ทั้งหมดของวันนี้")
                         dataAmount = Format(cashOutInPeriod, StringFormat_Price)
                         Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
                     End If
@@ -797,7 +792,7 @@ StartOfShopProcess:
 
         If displayCustomerCount Then
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-            dataDisplayType = GetLanguageText(27, 74, "จำนวนลูกค้าที่ยังใช้บริการอยู่")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 74, "จำนวนลูกค้าที่ยังใช้บริการอยู่")
             ' A DBNull count prints "-" instead of a number.
             If Not IsDBNull(dtCurrentCustomerInSession.Rows(0)("TotalCurrentCustomer")) Then
                 dataAmount = dtCurrentCustomerInSession.Rows(0)("TotalCurrentCustomer")
@@ -807,7 +802,7 @@ StartOfShopProcess:
 
             Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
-            dataDisplayType = GetLanguageText(27, 135, "จำนวนโต๊ะที่ยังใช้บริการอยู่")
+            dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 135, "จำนวนโต๊ะที่ยังใช้บริการอยู่")
             If Not IsDBNull(dtCurrentCustomerInSession.Rows(0)("TotalTransaction")) Then
                 dataAmount = dtCurrentCustomerInSession.Rows(0)("TotalTransaction")
             Else
@@ -817,11 +812,11 @@ StartOfShopProcess:
 
             If Not dclTotalPriceForUnFinishTransaction = 0 Then
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine, "", "", "", False)
-                dataDisplayType = GetLanguageText(27, 132, "ยอดรายการที่ยังไม่เก็บเงิน")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 132, "ยอดรายการที่ยังไม่เก็บเงิน")
                 dataAmount = Format(dclTotalPriceForUnFinishTransaction, StringFormat_Price)
                 Call InsertDataIntoBackOfficeReportList(sessionReportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeftRight, dataDisplayType, dataAmount, "", False)
 
-                dataDisplayType = GetLanguageText(27, 133, "ยอดรวมที่น่าจะได้")
+                dataDisplayType = GetLanguageText(LANG_SESSION_MAIN, 133, "ยอดรวมที่น่าจะได้")
                 ' When previous-shift detail ran, totalPayPrice already includes earlier shifts,
                 ' so this expected total covers the whole day.
                 dataAmount = Format(totalPayPrice + dclTotalPriceForUnFinishTransaction, StringFormat_Price)
@@ -835,7 +830,6 @@ StartOfShopProcess:
         If POSUseDatabaseForEachTerminal Then
             Call InsertNoteForNotEndDayInTerminalEndDayIntoList(dbUtil, conn, displayType, sessionReportList)
         End If
-Skip:
 EndOfSub:
     End Sub
 End Module

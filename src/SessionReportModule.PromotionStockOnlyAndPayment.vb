@@ -14,7 +14,7 @@ Partial Module SessionReportModule
         If dtSessionDiscountByPromotion.Rows.Count <= 0 Then
         Else
             Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine)
-            Dim lineText As String = POSLanguageFunction.GetLanguageText(27, LanguageEnum.DiscountType, "สรุปส่วนลดตามโปรโมชั่น")
+            Dim lineText As String = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.DiscountType, "สรุปส่วนลดตามโปรโมชั่น")
             Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, lineText, , , True)
 
             Dim discountByPromotionPrice As Decimal = 0
@@ -24,7 +24,7 @@ Partial Module SessionReportModule
                 ' PriceGroupID 0 marks discounts outside any promotion. Their label gets the
                 ' percent appended only when OtherPercentDiscount is nonzero.
                 If dtSessionDiscountByPromotion.Rows(i)("PriceGroupID") = 0 Then
-                    lineText = POSLanguageFunction.GetLanguageText(27, LanguageEnum.OtherDiscount, "ส่วนลดอื่น ๆ ")
+                    lineText = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.OtherDiscount, "ส่วนลดอื่น ๆ ")
                     If dtSessionDiscountByPromotion.Rows(i)("OtherPercentDiscount") <> 0 Then
                         lineText = lineText & Format(dtSessionDiscountByPromotion.Rows(i)("OtherPercentDiscount"), StringFormat_Amount) & " %"
                     End If
@@ -49,7 +49,7 @@ Partial Module SessionReportModule
                 If dtSessionDiscountByPromotion.Rows(i)("PromotionDiscount") = 0 Then
                     ' Only session form 7 prints a zero discount as "-". Every other form prints
                     ' the formatted zero.
-                    If sessionForm = 7 Then
+                    If sessionForm = SESSIONFORM_MELDEMEX Then
                         pAmount = "-"
                     Else
                         pAmount = Format(dtSessionDiscountByPromotion.Rows(i)("PromotionDiscount"), StringFormat_Price)
@@ -64,7 +64,7 @@ Partial Module SessionReportModule
                 Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, lineText, pAmount, pQty)
             Next
             'TotalDisc
-            lineText = POSLanguageFunction.GetLanguageText(27, LanguageEnum.TotalDiscount, "Total Discount") & " "
+            lineText = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.TotalDiscount, "Total Discount") & " "
             ' The totals include zero-count and zero-discount rows, since DBNulls were already
             ' turned into 0.
             pQty = Format(discountByPromotionQty, StringFormat_Amount)
@@ -111,7 +111,7 @@ Partial Module SessionReportModule
         If dtStockOnlyDetail.Rows.Count = 0 Then Exit Sub
 
 
-        lineText = POSLanguageFunction.GetLanguageText(27, LanguageEnum.SummaryStockOnlyPage, "สรุป Stock Only")
+        lineText = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.SummaryStockOnlyPage, "สรุป Stock Only")
         Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine)
         Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, lineText, , , True)
         ' This starts the per-DocType totals empty. The array is a ByVal parameter, so resizing
@@ -137,7 +137,7 @@ Partial Module SessionReportModule
                 End With
                 ' Setting 2 lists each product with its amount and price. Any other value hands
                 ' the row to the department/group breakdown instead.
-                If POSShopProperty("PrintStockOnlyInSession") = 2 Then
+                If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYALLPRODUCT Then
                     lineText = foundRow(i).Item("ProductName")
                     pAmount = Format(foundRow(i).Item("TotalAmount"), StringFormat_Amount)
                     pPrice = Format(foundRow(i).Item("TotalSalePrice"), StringFormat_Price)
@@ -152,7 +152,7 @@ Partial Module SessionReportModule
                 ' Only the first matching "other" row is printed and added to the DocType totals.
                 foundRow = dtSessionStockOnlySummaryOther.Select("DocType = " & dtStockOnlyDetail.Rows(sm).Item("DocType"))
                 If foundRow.Length <> 0 Then
-                    lineText = POSLanguageFunction.GetLanguageText(27, LanguageEnum.OtherTotal, "อื่น ๆ")
+                    lineText = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.OtherTotal, "อื่น ๆ")
                     pPrice = Format(foundRow(0).Item("TotalSalePrice"), StringFormat_Price)
                     pAmount = Format(foundRow(0).Item("TotalAmount"), StringFormat_Amount)
                     Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_Print3Column, lineText, pPrice, pAmount)
@@ -174,7 +174,7 @@ Partial Module SessionReportModule
         If dtSessionCurrencyExchange.Rows.Count = 0 Then Exit Sub
 
         Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_BlankLine)
-        Dim lineText As String = POSLanguageFunction.GetLanguageText(27, LanguageEnum.CurrencyDetail, "Currency Detail")
+        Dim lineText As String = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.CurrencyDetail, "Currency Detail")
         Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, lineText, , , True)
 
         For i As Integer = 0 To dtSessionCurrencyExchange.Rows.Count - 1
@@ -222,7 +222,7 @@ Partial Module SessionReportModule
                 Else
                     ' The type summary labels a missing card type as NotSpecified. The detail line
                     ' below builds its own label from type and bank.
-                    found.CreditCardTypeName = POSLanguageFunction.GetLanguageText(27, LanguageEnum.NotSpecified, "ไม่ระบุ")
+                    found.CreditCardTypeName = POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.NotSpecified, "ไม่ระบุ")
                 End If
                 found.TotalAmount = 0
                 found.TotalPrice = 0
@@ -240,7 +240,7 @@ Partial Module SessionReportModule
             If Trim(lineText) <> "" Then
                 lineText = " - " & Trim(lineText)
             Else
-                lineText = " - " & POSLanguageFunction.GetLanguageText(27, LanguageEnum.NotSpecified, "ไม่ระบุ")
+                lineText = " - " & POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.NotSpecified, "ไม่ระบุ")
             End If
 
             pAmount = Format(dtSessionPayByCreditCardDetail.Rows(i).Item("NoCard"), StringFormat_Amount)
@@ -256,7 +256,7 @@ Partial Module SessionReportModule
         Next
         ' The per-type summary block is added only when at least one card row exists.
         If creditCardSumList.Count > 0 Then
-            lineText = " " & POSLanguageFunction.GetLanguageText(27, LanguageEnum.SummaryCreditByType, "สรุปเครดิตการ์ดตามประเภท")
+            lineText = " " & POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.SummaryCreditByType, "สรุปเครดิตการ์ดตามประเภท")
             Call UtilModule.InsertDataIntoBackOfficeReportList(reportList, FrontReportForBackOffice_Data.ReportLineType.LineType_PrintLeft, lineText)
             For Each found In creditCardSumList
                 lineText = "  - " & found.CreditCardTypeName
@@ -272,8 +272,6 @@ Partial Module SessionReportModule
         If _sessionFormat.PrintPayByCashDetailByPaidStaff = False Then Exit Sub
         If dtSessionPayByCashDetailByPaidStaff.Rows.Count = 0 Then Exit Sub
 
-        Dim creditCardSumList As New ArrayList
-        Dim found As New CreditcardSummary_Data
         Dim lineText, pAmount, pPrice As String
         For i As Integer = 0 To dtSessionPayByCashDetailByPaidStaff.Rows.Count - 1
             lineText = ""
@@ -288,7 +286,7 @@ Partial Module SessionReportModule
             If Trim(lineText) <> "" Then
                 lineText = " - " & Trim(lineText)
             Else
-                lineText = " - " & POSLanguageFunction.GetLanguageText(27, LanguageEnum.NotSpecified, "ไม่ระบุ")
+                lineText = " - " & POSLanguageFunction.GetLanguageText(LANG_SESSION_MAIN, LanguageEnum.NotSpecified, "ไม่ระบุ")
             End If
 
             pAmount = Format(dtSessionPayByCashDetailByPaidStaff.Rows(i).Item("NoReceipt"), StringFormat_Amount)

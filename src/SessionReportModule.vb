@@ -35,7 +35,7 @@ Dim reportTitleString As String
             Case 2, 3, 4, 5, 6, 7, 8
                 'Do nothing
             Case Else
-                SessionFormForDisplay = 0
+                SessionFormForDisplay = SESSIONFORM_DEFAULT
         End Select
     End Function
 
