@@ -59,15 +59,15 @@ Partial Module SessionReportModule
                 strViewSummaryReceiptStatus = ""
         End Select
 
-        Dim showOnlySaleProduct As Integer
+        Dim groupSummaryType As Integer
 
-        ' DisplayByGroupAllSaleMode maps to filter 2 and viewSaleSummaryBy 3. Every other product
-        ' display type maps to 0 and 1. Both values are passed on to the summary queries
-        ' unchanged.
+        ' DisplayByGroupAllSaleMode sums over all sale modes in both the group summary type and
+        ' viewSaleSummaryBy. Every other product display type sums by sale mode. Both values are
+        ' passed on to the summary queries unchanged.
         If _sessionFormat.DisplaySessionProductType = SessionFormat_Data.DisplaySessionProduct.DisplayByGroupAllSaleMode Then
-            showOnlySaleProduct = 2
+            groupSummaryType = GROUPSUMMARYSESSION_FORALLSALEMODE
         Else
-            showOnlySaleProduct = 0
+            groupSummaryType = GROUPSUMMARYSESSION_FOREACHSALEMODE
         End If
 
         Dim hasStockOnlySummary As Boolean
@@ -150,9 +150,9 @@ Partial Module SessionReportModule
 
         Dim viewSaleSummaryBy As Integer
         If _sessionFormat.DisplaySessionProductType = SessionFormat_Data.DisplaySessionProduct.DisplayByGroupAllSaleMode Then
-            viewSaleSummaryBy = 3
+            viewSaleSummaryBy = SALESUMMARYSESSION_BYALLSALEMODE
         Else
-            viewSaleSummaryBy = 1
+            viewSaleSummaryBy = SALESUMMARYSESSION_BYSALEMODE
         End If
 
 
@@ -178,15 +178,14 @@ Partial Module SessionReportModule
             dtSessionStockOnlySummaryOther = New DataTable
         Else
             ' Only reached when the read in the Try above succeeded. Value 2 uses the all-product
-            ' query with mode 1. Every other non-zero value uses the sale summary query with mode
-            ' 2.
+            ' query. Every other non-zero value uses the sale summary query. Both sum by DocType.
             If POSShopProperty("PrintStockOnlyInSession") = STOCKONLYINSESSSION_DISPLAYALLPRODUCT Then
                 dtSessionStockOnlySummary = GetSaleAllProductSummaryDisplayInSession(dbUtil, _
                                                                                      conn, _
                                                                                      POSComputerID, _
                                                                                      viewCashOutStatus, _
                                                                                      viewPayDetailReceiptStatus, _
-                                                                                     1, _
+                                                                                     GROUPSUMMARYSESSION_FOROTHERRECEIPT, _
                                                                                      GetCurrentLangIDForProductGroupName(), _
                                                                                      GetCurrentLangIDForProductName())
             Else
@@ -195,17 +194,17 @@ Partial Module SessionReportModule
                                                                     POSComputerID, _
                                                                     viewCashOutStatus, _
                                                                     viewPayDetailReceiptStatus, _
-                                                                    2, _
+                                                                    SALESUMMARYSESSION_BYRECEIPT, _
                                                                     GetCurrentLangIDForProductGroupName())
             End If
-            ' The other-product stock-only query always uses mode 2 and False, whichever branch
+            ' The other-product stock-only query always sums by DocType with False, whichever branch
             ' filled the main stock-only table.
             dtSessionStockOnlySummaryOther = GetSaleSummaryOtherProductInSession(dbUtil, _
                                                                                  conn, _
                                                                                  POSComputerID, _
                                                                                  viewCashOutStatus, _
                                                                                  viewPayDetailReceiptStatus, _
-                                                                                 2, _
+                                                                                 SALESUMMARYSESSION_BYRECEIPT, _
                                                                                  False)
         End If
 
@@ -356,7 +355,7 @@ Partial Module SessionReportModule
                                                         POSComputerID, _
                                                         statusForSaleInSession, _
                                                         viewPayDetailReceiptStatus, _
-                                                        showOnlySaleProduct, _
+                                                        groupSummaryType, _
                                                         GetCurrentLangIDForProductGroupName(), _
                                                         GetCurrentLangIDForProductDeptName)
 
@@ -366,7 +365,7 @@ Partial Module SessionReportModule
                                                               POSComputerID, _
                                                               statusForSaleInSession, _
                                                               viewPayDetailReceiptStatus, _
-                                                              showOnlySaleProduct, _
+                                                              groupSummaryType, _
                                                               GetCurrentLangIDForProductGroupName(), _
                                                               GetCurrentLangIDForProductDeptName(), _
                                                               GetCurrentLangIDForProductName)
@@ -377,7 +376,7 @@ Partial Module SessionReportModule
                                                                                      POSComputerID, _
                                                                                      statusForSaleInSession, _
                                                                                      viewPayDetailReceiptStatus, _
-                                                                                     showOnlySaleProduct, _
+                                                                                     groupSummaryType, _
                                                                                      GetCurrentLangIDForProductGroupName(), _
                                                                                      GetCurrentLangIDForProductName)
 
@@ -559,7 +558,7 @@ Partial Module SessionReportModule
                                                                              POSComputerID, _
                                                                              viewCashOutStatus, _
                                                                              viewPayDetailReceiptStatus, _
-                                                                             1, _
+                                                                             GROUPSUMMARYSESSION_FOROTHERRECEIPT, _
                                                                              GetCurrentLangIDForProductGroupName(), _
                                                                              GetCurrentLangIDForProductDeptName)
 
@@ -569,7 +568,7 @@ Partial Module SessionReportModule
                                                                                    POSComputerID, _
                                                                                    viewCashOutStatus, _
                                                                                    viewPayDetailReceiptStatus, _
-                                                                                   1, _
+                                                                                   GROUPSUMMARYSESSION_FOROTHERRECEIPT, _
                                                                                    GetCurrentLangIDForProductGroupName(), _
                                                                                    GetCurrentLangIDForProductDeptName(), _
                                                                                    GetCurrentLangIDForProductName)
@@ -579,7 +578,7 @@ Partial Module SessionReportModule
                                                                                                           POSComputerID, _
                                                                                                           viewCashOutStatus, _
                                                                                                           viewPayDetailReceiptStatus, _
-                                                                                                          1, _
+                                                                                                          GROUPSUMMARYSESSION_FOROTHERRECEIPT, _
                                                                                                           GetCurrentLangIDForProductGroupName(), _
                                                                                                           GetCurrentLangIDForProductName)
                     End If

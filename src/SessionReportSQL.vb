@@ -35,10 +35,10 @@ Class SessionReportSQL
             whereDocType = " "
         End If
 
-        sqlCmd = "Drop Table If Exists SessionOrderDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionOrderDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists SessionOrderDetailTemp" & CStr(sessionComID) & " (" & _
+        sqlCmd = "Create Table If Not Exists SessionOrderDetailTemp" & sessionComID & " (" & _
                     "SessionID int Not Null,  " & _
                     "SessionComputerID int Not Null, " & _
                     "TransactionID int Not Null, " & _
@@ -69,16 +69,16 @@ Class SessionReportSQL
                     "DocType int NOT NULL); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "ALTER TABLE SessionOrderDetailTemp" & CStr(sessionComID) & " ADD INDEX SessionOrderTempIndex (TransactionID, ComputerID, OrderDetailID);"
+        sqlCmd = "ALTER TABLE SessionOrderDetailTemp" & sessionComID & " ADD INDEX SessionOrderTempIndex (TransactionID, ComputerID, OrderDetailID);"
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "ALTER TABLE SessionOrderDetailTemp" & CStr(sessionComID) & " ADD INDEX SessionProductTempIndex (ProductID);"
+        sqlCmd = "ALTER TABLE SessionOrderDetailTemp" & sessionComID & " ADD INDEX SessionProductTempIndex (ProductID);"
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionTransactionDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionTransactionDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists SessionTransactionDetailTemp" & CStr(sessionComID) & " (" & _
+        sqlCmd = "Create Table If Not Exists SessionTransactionDetailTemp" & sessionComID & " (" & _
                     "TransactionID int Not Null, " & _
                    "ComputerID int Not Null, " & _
                    "ShopID int NOT NULL, " & _
@@ -111,13 +111,13 @@ Class SessionReportSQL
                    "ServiceChargePercent decimal(5,2), VATPercent decimal(5,2)); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "ALTER TABLE SessionTransactionDetailTemp" & CStr(sessionComID) & " ADD INDEX SessionTransTempIndex (TransactionID, ComputerID);"
+        sqlCmd = "ALTER TABLE SessionTransactionDetailTemp" & sessionComID & " ADD INDEX SessionTransTempIndex (TransactionID, ComputerID);"
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionPromotionTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionPromotionTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists SessionPromotionTemp" & CStr(sessionComID) & " (" & _
+        sqlCmd = "Create Table If Not Exists SessionPromotionTemp" & sessionComID & " (" & _
                     "PriceGroupID int Not Null,  " & _
                     "PromotionDiscount decimal(18,4), " & _
                     "OtherPercentDiscount decimal(5,2), " & _
@@ -127,19 +127,19 @@ Class SessionReportSQL
                     "PromotionCount int NOT NULL); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists SessionDetailTemp" & CStr(sessionComID) & " " & _
+        sqlCmd = "Create Table If Not Exists SessionDetailTemp" & sessionComID & " " & _
                     "(SessionID int Not Null, " &
                     "ComputerID int Not Null); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
         If sessionStartDate = "" Then
-            sqlCmd = "Insert INTO SessionDetailTemp" & CStr(sessionComID) & "(SessionID, ComputerID) " & _
+            sqlCmd = "Insert INTO SessionDetailTemp" & sessionComID & "(SessionID, ComputerID) " & _
                                 " VALUES(" & sessionID & "," & comID & ") "
             dbUtil.sqlExecute(sqlCmd, objcnn)
         Else
-            sqlCmd = "Insert INTO SessionDetailTemp" & CStr(sessionComID) & "(SessionID, ComputerID) " & _
+            sqlCmd = "Insert INTO SessionDetailTemp" & sessionComID & "(SessionID, ComputerID) " & _
                      "Select SessionID, ComputerID From " & _
                         "Session Where SessionDate >= " & sessionStartDate & " AND SessionDate <= " & sessionEndDate & _
                         " AND ProductLevelID = " & sessionInShopID
@@ -153,7 +153,7 @@ Class SessionReportSQL
             sqlExemptVAT = ", 0 as TransactionExemptVAT "
         End If
 
-        sqlCmd = "Insert INTO SessionTransactionDetailTemp" & CStr(sessionComID) & "(TransactionID, ComputerID,  " & _
+        sqlCmd = "Insert INTO SessionTransactionDetailTemp" & sessionComID & "(TransactionID, ComputerID,  " & _
                      "ShopID, SessionID, SessionComputerID, PaidStaffID, NoCustomer, TransactionStatusID, " & _
                      "NoPrintBillDetail, OtherAmountDiscount, " & _
                      " OtherPercentDiscount, TransactionVATable, TransactionVAT, ExcludeVAT, ServiceCharge, ServiceChargeVAT, MemberPriceGroupID, " & _
@@ -171,7 +171,7 @@ Class SessionReportSQL
                          " Round(ot.ReceiptSalePrice, " & noDecimalDigitForCalcatePrice & "), Round(ot.ReceiptDiscount, " & noDecimalDigitForCalcatePrice & "), " & _
                          " Round(ot.OtherIncome, " & noDecimalDigitForCalcatePrice & "), Round(ot.OtherIncomeVAT, " & noDecimalDigitForCalcatePrice & "), " & _
                          " ot.ServiceChargePercent, ot.VATPercent " & sqlExemptVAT & _
-                         " From OrderTransaction ot, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                         " From OrderTransaction ot, SessionDetailTemp" & sessionComID & " sd " & _
                          " Where ot.TransactionStatusID IN " & receiptTransStatus & _
                          " AND sd.SessionID = ot.SessionID AND " & _
                          " sd.ComputerID = ot.CloseComputerID " & whereDocType
@@ -189,7 +189,7 @@ Class SessionReportSQL
                         " Round(ot.ReceiptSalePrice, " & noDecimalDigitForCalcatePrice & "), Round(ot.ReceiptDiscount, " & noDecimalDigitForCalcatePrice & "), " & _
                         " Round(ot.OtherIncome, " & noDecimalDigitForCalcatePrice & "), Round(ot.OtherIncomeVAT, " & noDecimalDigitForCalcatePrice & "), " & _
                         " ot.ServiceChargePercent, ot.VATPercent " & sqlExemptVAT & _
-                        " From OrderTransaction ot, SessionDetailTemp" & CStr(sessionComID) & " sd, PayDetail pd " & _
+                        " From OrderTransaction ot, SessionDetailTemp" & sessionComID & " sd, PayDetail pd " & _
                         " Where ot.TransactionStatusID IN " & receiptTransStatus & _
                         " AND sd.SessionID = ot.SessionID AND " & _
                         " sd.ComputerID = ot.CloseComputerID AND ot.TransactionID = pd.TransactionID AND ot.ComputerID = pd.ComputerID AND " & _
@@ -210,7 +210,7 @@ Class SessionReportSQL
                              " Round(ot.ReceiptSalePrice, " & noDecimalDigitForCalcatePrice & "), Round(ot.ReceiptDiscount, " & noDecimalDigitForCalcatePrice & "), " & _
                              " Round(ot.OtherIncome, " & noDecimalDigitForCalcatePrice & "), Round(ot.OtherIncomeVAT, " & noDecimalDigitForCalcatePrice & "), " & _
                              " ot.ServiceChargePercent, ot.VATPercent " & sqlExemptVAT & _
-                             " From PickTransactionDetail p, OrderTransaction ot, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                             " From PickTransactionDetail p, OrderTransaction ot, SessionDetailTemp" & sessionComID & " sd " & _
                              " Where p.TransactionID = ot.TransactionID AND p.ComputerID = ot.ComputerID AND " & _
                              " ot.TransactionStatusID IN " & receiptTransStatus & _
                              " AND sd.SessionID = ot.SessionID AND " & _
@@ -219,7 +219,7 @@ Class SessionReportSQL
 
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO SessionOrderDetailTemp" & CStr(sessionComID) & "(SessionID, SessionComputerID, TransactionID, " & _
+        sqlCmd = "Insert INTO SessionOrderDetailTemp" & sessionComID & "(SessionID, SessionComputerID, TransactionID, " & _
                     " ComputerID, OrderDetailID, ProductID, OtherFoodName, OtherProductGroupID, Amount, MemberDiscount, StaffDiscount, " & _
                     " CouponDiscount, VoucherDiscount, OtherPercentDiscount, EachProductOtherDiscount, " & _
                     " NormalPricePromotionDiscount, PricePromotionDiscount, TotalPrice, SalePrice, " & _
@@ -234,44 +234,44 @@ Class SessionReportSQL
                     " Round(odd.SalePrice, " & noDecimalDigitForCalcatePrice & "), Round(odd.TotalRetailPrice, " & noDecimalDigitForCalcatePrice & "),  " & _
                     " od.ProductSetType, ot.ShopID, od.SaleMode, od.PromotionPriceID, od.PromotionNPriceID, ot.TransactionStatusID,  " & _
                     " od.OrderStatusID, ot.DocType " & _
-                    " From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, OrderDetail od, OrderDiscountDetail odd " & _
+                    " From SessionTransactionDetailTemp" & sessionComID & " ot, OrderDetail od, OrderDiscountDetail odd " & _
                     " Where ot.TransactionID = od.TransactionID AND ot.ComputerID = od.ComputerID AND   " & _
                     " od.OrderDetailID = odd.OrderDetailID AND od.TransactionID = odd.TransactionID AND od.ComputerID = odd.ComputerID AND   " & _
                     " od.OrderStatusID IN " & orderStatus & " AND ot.TransactionStatusID IN " & receiptTransStatus & " AND   " & _
                     " od.ProductSetType NOT IN " & productSetNotInclude
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Update SessionOrderDetailTemp" & CStr(sessionComID) & " Set OrderStatusID = " & _
+        sqlCmd = "Update SessionOrderDetailTemp" & sessionComID & " Set OrderStatusID = " & _
                     "1" & " Where OrderStatusID = " & "2"
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Update SessionOrderDetailTemp" & CStr(sessionComID) & " Set NormalPricePromotionDiscount = Round(TotalRetailPrice, " & _
+        sqlCmd = "Update SessionOrderDetailTemp" & sessionComID & " Set NormalPricePromotionDiscount = Round(TotalRetailPrice, " & _
                     noDecimalDigitForCalcatePrice & ") - Round(TotalPrice, " & noDecimalDigitForCalcatePrice & "), " & _
                     "TotalPrice = Round(TotalRetailPrice, " & noDecimalDigitForCalcatePrice & ") Where PromotionPriceID <> 0 AND " & _
                     "ProductSetType >= 0 "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Update SessionOrderDetailTemp" & CStr(sessionComID) & " Set PricePromotionDiscount = Round(TotalRetailPrice, " & _
+        sqlCmd = "Update SessionOrderDetailTemp" & sessionComID & " Set PricePromotionDiscount = Round(TotalRetailPrice, " & _
                  noDecimalDigitForCalcatePrice & ") - Round(TotalPrice, " & noDecimalDigitForCalcatePrice & "), " & _
                  "TotalPrice = Round(TotalRetailPrice, " & noDecimalDigitForCalcatePrice & ") Where PromotionNPriceID <> 0 AND " & _
                  "ProductSetType >= 0 AND PricePromotionDiscount = 0 "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO SessionPromotionTemp" & CStr(sessionComID) & "(PriceGroupID, PromotionDiscount, " & _
+        sqlCmd = "Insert INTO SessionPromotionTemp" & sessionComID & "(PriceGroupID, PromotionDiscount, " & _
                  " OtherPercentDiscount, OrderingNo, TransactionStatusID, OrderStatusID, PromotionCount) " & _
                    " Select op.PriceGroupID, Sum(Round(op.DiscountPrice, " & noDecimalDigitForCalcatePrice & ")), " & _
                    " op.OtherPercentDiscount, Min(op.CalculateOrder), " & _
                    " so.TransactionStatusID, so.OrderStatusID, Count(Distinct op.TransactionID, op.ComputerID, op.DiscountNo) as PromotionCount " & _
-                   " From SessionOrderDetailTemp" & CStr(sessionComID) & " so, OrderPromotionDiscountDetail op " & _
+                   " From SessionOrderDetailTemp" & sessionComID & " so, OrderPromotionDiscountDetail op " & _
                    " Where so.TransactionID = op.TransactionID AND so.ComputerID = op.ComputerID AND " & _
                    "so.OrderDetailID = op.OrderDetailID Group by op.PriceGroupID, so.TransactionStatusID, so.OrderStatusID, op.OtherPercentDiscount "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO SessionPromotionTemp" & CStr(sessionComID) & "(PriceGroupID, PromotionDiscount, " & _
+        sqlCmd = "Insert INTO SessionPromotionTemp" & sessionComID & "(PriceGroupID, PromotionDiscount, " & _
                     " OtherPercentDiscount, OrderingNo, TransactionStatusID, OrderStatusID, PromotionCount) " & _
                     " Select so.PromotionNPriceID, Sum(so.PricePromotionDiscount), 0, 0, so.TransactionStatusID, so.OrderStatusID, " & _
                     " Count(*) as PromotionCount " & _
-                    " From SessionOrderDetailTemp" & CStr(sessionComID) & " so LEFT OUTER JOIN OrderPromotionDiscountDetail op ON " & _
+                    " From SessionOrderDetailTemp" & sessionComID & " so LEFT OUTER JOIN OrderPromotionDiscountDetail op ON " & _
                     " so.TransactionID = op.TransactionID AND so.ComputerID = op.ComputerID AND so.OrderDetailID = op.OrderDetailID AND " & _
                     " so.PromotionNPriceID = op.PriceGroupID " & _
                     " Where so.PricePromotionDiscount <> 0 AND so.PromotionNPriceID <> 0 AND op.OrderDetailID IS NULL " & _
@@ -279,7 +279,7 @@ Class SessionReportSQL
                     " UNION " & _
                     " Select so.PromotionPriceID, Sum(so.NormalPricePromotionDiscount), 0, 0, so.TransactionStatusID, so.OrderStatusID, " & _
                     " Count(*) as PromotionCount " & _
-                    " From SessionOrderDetailTemp" & CStr(sessionComID) & " so LEFT OUTER JOIN OrderPromotionDiscountDetail op ON " & _
+                    " From SessionOrderDetailTemp" & sessionComID & " so LEFT OUTER JOIN OrderPromotionDiscountDetail op ON " & _
                     " so.TransactionID = op.TransactionID AND so.ComputerID = op.ComputerID AND so.OrderDetailID = op.OrderDetailID AND " & _
                     " so.PromotionPriceID = op.PriceGroupID " & _
                     " Where so.NormalPricePromotionDiscount <> 0 AND so.PromotionPriceID <> 0 AND op.OrderDetailID IS NULL " & _
@@ -287,10 +287,10 @@ Class SessionReportSQL
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
         If isIncludeRedeem = True Then
-            sqlCmd = "Drop Table If Exists SessionRedeemOrderDetailTemp" & CStr(sessionComID) & "; "
+            sqlCmd = "Drop Table If Exists SessionRedeemOrderDetailTemp" & sessionComID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Create Table If Not Exists SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " (" & _
+            sqlCmd = "Create Table If Not Exists SessionRedeemOrderDetailTemp" & sessionComID & " (" & _
                         "SessionID int Not Null,  " & _
                         "SessionComputerID int Not Null, " & _
                         "TransactionID int Not Null, " & _
@@ -310,13 +310,13 @@ Class SessionReportSQL
                         "IsForPayment tinyint NOT NULL); "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "ALTER TABLE SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " ADD INDEX SessionProductTempIndex (ProductID);"
+            sqlCmd = "ALTER TABLE SessionRedeemOrderDetailTemp" & sessionComID & " ADD INDEX SessionProductTempIndex (ProductID);"
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Drop Table If Exists SessionRedeemTransactionDetailTemp" & CStr(sessionComID) & "; "
+            sqlCmd = "Drop Table If Exists SessionRedeemTransactionDetailTemp" & sessionComID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Create Table If Not Exists SessionRedeemTransactionDetailTemp" & CStr(sessionComID) & " (" & _
+            sqlCmd = "Create Table If Not Exists SessionRedeemTransactionDetailTemp" & sessionComID & " (" & _
                         "TransactionID int Not Null, " & _
                         "ComputerID int Not Null, " & _
                         "ShopID int NOT NULL, " & _
@@ -332,26 +332,26 @@ Class SessionReportSQL
                          "IsForPayment tinyint NOT NULL); "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Insert INTO SessionRedeemTransactionDetailTemp" & CStr(sessionComID) & "(TransactionID, ComputerID, " & _
+            sqlCmd = "Insert INTO SessionRedeemTransactionDetailTemp" & sessionComID & "(TransactionID, ComputerID, " & _
                          " ShopID, SessionID, SessionComputerID, TransactionStatusID, DocType, ReceiptYear, ReceiptMonth, ReceiptID, " & _
                          " TotalRedeemPoint, PaymentAmount, IsForPayment) " & _
                          " Select ot.TransactionID, ot.ComputerID, ot.ShopID, ot.SessionID, ot.ComputerID, ot.TransactionStatusID, " & _
                          " DocType, ReceiptYear, ReceiptMonth, ReceiptID, ot.TotalRedeemPoint, Round(PaymentAmount, " & noDecimalDigitForCalcatePrice & "), " & _
                          "IsForPayment " & _
-                         " From RedeemPointOrderTransaction ot, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                         " From RedeemPointOrderTransaction ot, SessionDetailTemp" & sessionComID & " sd " & _
                          " Where ot.TransactionStatusID IN " & receiptTransStatus & _
                          " AND sd.SessionID = ot.SessionID AND " & _
                          " sd.ComputerID = ot.ComputerID "
 
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Insert INTO SessionRedeemOrderDetailTemp" & CStr(sessionComID) & "(SessionID, SessionComputerID, TransactionID, " & _
+            sqlCmd = "Insert INTO SessionRedeemOrderDetailTemp" & sessionComID & "(SessionID, SessionComputerID, TransactionID, " & _
                     " ComputerID, OrderDetailID, RedeemID, ProductID, Amount, IsCreateVoucherCoupon, VoucherTypeID, TypeID, " & _
                     " PointPerUnit, TotalPoint, PaymentAmount, TransactionStatusID, ShopID, IsForPayment) " & _
                     " Select ot.SessionID, ot.SessionComputerID, ot.TransactionID, ot.ComputerID, od.OrderDetailID,  " & _
                     " od.RedeemID, od.ProductID, od.Amount, od.IsCreateVoucherCoupon, od.VoucherTypeID, od.TypeID,  " & _
                     " od.PointPerUnit, od.TotalPoint, od.PaymentAmount, ot.TransactionStatusID, ot.ShopID, ot.IsForPayment " & _
-                    " From SessionRedeemTransactionDetailTemp" & CStr(sessionComID) & " ot, RedeemPointOrderDetail od " & _
+                    " From SessionRedeemTransactionDetailTemp" & sessionComID & " ot, RedeemPointOrderDetail od " & _
                     " Where ot.TransactionID = od.TransactionID AND ot.ComputerID = od.ComputerID AND  " & _
                     " ot.TransactionStatusID IN " & receiptTransStatus & " "
 
@@ -364,23 +364,23 @@ Class SessionReportSQL
     Public Shared Function DropSessionTempTable(ByVal dbUtil As CDBUtil, objcnn As MySql.Data.MySqlClient.MySqlConnection, sessionComID As Integer, isIncludeRedeem As Boolean) As Integer
         Dim sqlCmd As String
 
-        sqlCmd = "Drop Table If Exists SessionOrderDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionOrderDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionTransactionDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionTransactionDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionPromotionTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionPromotionTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists SessionDetailTemp" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionDetailTemp" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
         If isIncludeRedeem = True Then
-            sqlCmd = "Drop Table If Exists SessionRedeemOrderDetailTemp" & CStr(sessionComID) & "; "
+            sqlCmd = "Drop Table If Exists SessionRedeemOrderDetailTemp" & sessionComID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
-            sqlCmd = "Drop Table If Exists SessionRedeemTransactionDetailTemp" & CStr(sessionComID) & "; "
+            sqlCmd = "Drop Table If Exists SessionRedeemTransactionDetailTemp" & sessionComID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
         End If
 
@@ -389,7 +389,7 @@ Class SessionReportSQL
 
     Public Shared Function GetSaleAllProductSummaryDisplayInSession(ByVal dbUtil As CDBUtil, objCnn As MySql.Data.MySqlClient.MySqlConnection, _
                                                                     sessionComID As Integer, transStatus As String, orderStatus As String, _
-                                                                    groupBySaleMode As Integer, langIDForProductGroupName As Integer, _
+                                                                    groupSummaryType As Integer, langIDForProductGroupName As Integer, _
                                                                     langIDForProductName As Integer) As DataTable
         Dim sqlCmd As String
         Dim strGroupSQL As String
@@ -403,11 +403,11 @@ Class SessionReportSQL
         If orderStatus <> "" Then
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
-        Select Case groupBySaleMode
-            Case 2
+        Select Case groupSummaryType
+            Case GROUPSUMMARYSESSION_FORALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, "
                 strGroupSQL = " "
-            Case 1
+            Case GROUPSUMMARYSESSION_FOROTHERRECEIPT
                 strSelectSQL = " sd.DocType, "
                 strGroupSQL = " sd.DocType, "
             Case Else
@@ -417,7 +417,7 @@ Class SessionReportSQL
         sqlCmd = "Select " & strSelectSQL & strProductNameSQL & " as ProductName, " & strSummaryByGroupName & " as GroupName,  " & _
                  " pg.ProductGroupID as GroupID, sd.Amount as TotalAmount,  " & _
                  " sd.TotalPrice as TotalSalePrice, pl.ProductLevelName as ShopName, " & _
-                 "sd.ProductSetType, sd.OrderStatusID From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd, " & _
+                 "sd.ProductSetType, sd.OrderStatusID From SessionOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd, " & _
                  "  ProductGroup pg, ProductLevel pl Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND  " & _
                  " sd.ShopID = pl.ProductLevelID " & whereSQL & _
                  "Order by ShopName, " & strGroupSQL & "pg.ProductGroupOrdering, GroupName, GroupID,  p.ProductOrdering, ProductName, sd.ProductSetType DESC "
@@ -442,15 +442,15 @@ Class SessionReportSQL
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
         Select Case saleSummaryType
-            Case 2
+            Case SALESUMMARYSESSION_BYRECEIPT
                 strSelectSQL = " sd.DocType, pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, pl.ProductLevelID as ShopID, "
                 strGroupSQL = "sd.DocType, "
                 strOrderSQL = "ShopCode, ShopName, sd.DocType, "
-            Case 1
+            Case SALESUMMARYSESSION_BYSALEMODE
                 strSelectSQL = " sd.SaleMode, pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, pl.ProductLevelID as ShopID, "
                 strGroupSQL = "sd.SaleMode, "
                 strOrderSQL = "ShopCode, ShopName, sd.SaleMode, "
-            Case 3
+            Case SALESUMMARYSESSION_BYALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, pl.ProductLevelID as ShopID, "
                 strGroupSQL = " "
                 strOrderSQL = "ShopCode, ShopName, "
@@ -462,7 +462,7 @@ Class SessionReportSQL
         Dim sqlCmd As String
         sqlCmd = "Select " & strSelectSQL & strSummaryByGroupName & " as GroupName, " & _
                   "pg.ProductGroupID as GroupID,  Sum(sd.Amount) as TotalAmount, " & _
-                 "Sum(sd.TotalPrice) as TotalSalePrice, Sum(sd.TotalPrice - sd.SalePrice) as TotalDiscount From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                 "Sum(sd.TotalPrice) as TotalSalePrice, Sum(sd.TotalPrice - sd.SalePrice) as TotalDiscount From SessionOrderDetailTemp" & sessionComID & " sd, " & _
                  "Products p, ProductDept pd, ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID And p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                  "sd.ShopID = pl.ProductLevelID " & whereSQL & _
@@ -489,15 +489,15 @@ Class SessionReportSQL
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
         Select Case saleSummaryType
-            Case 2
+            Case SALESUMMARYSESSION_BYRECEIPT
                 strSelectSQL = " sd.DocType, "
                 strGroupSQL = " sd.DocType "
                 strGroupOtherProductSQL = " DocType "
-            Case 1
+            Case SALESUMMARYSESSION_BYSALEMODE
                 strSelectSQL = " sd.SaleMode, "
                 strGroupSQL = " sd.SaleMode "
                 strGroupOtherProductSQL = " SaleMode "
-            Case 3
+            Case SALESUMMARYSESSION_BYALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, "
                 strGroupSQL = ""
                 strGroupOtherProductSQL = " SaleMode "
@@ -519,7 +519,7 @@ Class SessionReportSQL
         End If
         sqlCmd = "Select " & strSelectSQL & _
                  " Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice, " & _
-                 "Sum(sd.SalePrice) as SalePrice, Count(*) as RecordCount From SessionOrderDetailTemp" & CStr(sessionComID) & " sd " & _
+                 "Sum(sd.SalePrice) as SalePrice, Count(*) as RecordCount From SessionOrderDetailTemp" & sessionComID & " sd " & _
                  "Where sd.ProductID = 0 " & whereSQL
         If strGroupSQL <> "" Then
             sqlCmd = sqlCmd & "Group by " & strGroupSQL
@@ -544,7 +544,7 @@ Class SessionReportSQL
         sqlCmd = "Select SessionDate, OpenSessionAmount, CloseSessionAmount, OpenSessionDateTime, CloseSessionDateTime, " & _
                  " ss.ProductLevelID, ProductLevelName, c.ComputerName, " & _
                  "ShopType, OpenStaffID, CloseStaffID, ss.ComputerID, ss.IsEndDaySession, c.POSFunction " & _
-                 "From Session ss, ProductLevel pl, ComputerName c, SessionDetailTemp" & CStr(sessionComputerID) & " sd " & _
+                 "From Session ss, ProductLevel pl, ComputerName c, SessionDetailTemp" & sessionComputerID & " sd " & _
                  " Where ss.SessionID = sd.SessionID AND ss.ComputerID = sd.ComputerID AND ss.ComputerID = c.ComputerID AND  " & _
                  " ss.ProductLevelID = pl.ProductLevelID Order By ss.SessionDate, ss.ComputerID, ss.OpenSessionDateTime, ss.CloseSessionDateTime "
         Return dbUtil.List(sqlCmd, objCnn)
@@ -552,7 +552,7 @@ Class SessionReportSQL
 
     Public Shared Function GetSaleDeptSummaryInSession(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection,
                                                        ByVal sessionComID As Integer, _
-                                                        transStatus As String, orderStatus As String, groupBySaleMode As Integer, _
+                                                        transStatus As String, orderStatus As String, groupSummaryType As Integer, _
                                                         langIDForProductGroupName As Integer, langIDForProductDeptName As Integer) As DataTable
         Dim sqlCmd As String
         Dim strGroupSQL As String
@@ -568,11 +568,11 @@ Class SessionReportSQL
         If orderStatus <> "" Then
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
-        Select Case groupBySaleMode
-            Case 2
+        Select Case groupSummaryType
+            Case GROUPSUMMARYSESSION_FORALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, "
                 strGroupSQL = " "
-            Case 1
+            Case GROUPSUMMARYSESSION_FOROTHERRECEIPT
                 strSelectSQL = " sd.DocType, "
                 strGroupSQL = " sd.DocType, "
             Case Else
@@ -583,7 +583,7 @@ Class SessionReportSQL
                  strSummaryByGroupName & " as GroupName, pg.ProductGroupID as GroupID,  " & _
                  "  Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice,  " & _
                  "  pl.ProductLevelName as ShopName " & _
-                 "From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,  " & _
+                 "From SessionOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,  " & _
                  " ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND    " & _
                  " sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 1 " & whereSQL & _
@@ -595,7 +595,7 @@ Class SessionReportSQL
 
     Public Shared Function GetSaleProductSummaryInSession(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection,
                                                           ByVal sessionComID As Integer, _
-                                                          transStatus As String, orderStatus As String, groupBySaleMode As Integer, _
+                                                          transStatus As String, orderStatus As String, groupSummaryType As Integer, _
                                                           langIDForProductGroupName As Integer, langIDForProductDeptName As Integer, _
                                                           langIDForProductName As Integer) As DataTable
 
@@ -613,11 +613,11 @@ Class SessionReportSQL
         If orderStatus <> "" Then
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
-        Select Case groupBySaleMode
-            Case 2
+        Select Case groupSummaryType
+            Case GROUPSUMMARYSESSION_FORALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, "
                 strGroupSQL = " "
-            Case 1
+            Case GROUPSUMMARYSESSION_FOROTHERRECEIPT
                 strSelectSQL = " sd.DocType, "
                 strGroupSQL = " sd.DocType, "
             Case Else
@@ -630,7 +630,7 @@ Class SessionReportSQL
                  "pd.ProductDeptID as DeptID, " & strSummaryByGroupName & " as GroupName,   " & _
                  "pg.ProductGroupID as GroupID, Sum(sd.Amount) as TotalAmount,   " & _
                   "Sum(sd.TotalPrice) as TotalSalePrice, pl.ProductLevelName as ShopName, sd.ProductSetType, sd.OrderStatusID " & _
-                 "From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,   " & _
+                 "From SessionOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,   " & _
                  "ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                  "sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 1 AND   " & _
@@ -646,7 +646,7 @@ Class SessionReportSQL
 
     Public Shared Function GetSaleProductSummaryDeptNotDisplayInSession(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection,
                                                                         ByVal sessionComID As Integer, _
-                                                                        transStatus As String, orderStatus As String, groupBySaleMode As Integer, _
+                                                                        transStatus As String, orderStatus As String, groupSummaryType As Integer, _
                                                                         langIDForProductGroupName As Integer, langIDForProductName As Integer) As DataTable
 
         Dim strGroupSQL As String
@@ -661,11 +661,11 @@ Class SessionReportSQL
         If orderStatus <> "" Then
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
-        Select Case groupBySaleMode
-            Case 2
+        Select Case groupSummaryType
+            Case GROUPSUMMARYSESSION_FORALLSALEMODE
                 strSelectSQL = " 0 as SaleMode, "
                 strGroupSQL = " "
-            Case 1
+            Case GROUPSUMMARYSESSION_FOROTHERRECEIPT
                 strSelectSQL = " sd.DocType, "
                 strGroupSQL = " sd.DocType, "
             Case Else
@@ -677,7 +677,7 @@ Class SessionReportSQL
                 strSummaryByGroupName & " as GroupName,   " & _
                  "pg.ProductGroupID as GroupID, Sum(sd.Amount) as TotalAmount,   " & _
                   "Sum(sd.TotalPrice) as TotalSalePrice, pl.ProductLevelName as ShopName, sd.ProductSetType,   " & _
-                  "sd.OrderStatusID From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,   " & _
+                  "sd.OrderStatusID From SessionOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,   " & _
                     "ProductGroup pg, ProductLevel pl " & _
                     "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                     "sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 0 AND   " & _
@@ -701,7 +701,7 @@ Class SessionReportSQL
             whereSQL = whereSQL & " AND sd.OrderStatusID IN (" & orderStatus & ") "
         End If
         sqlCmd = "Select pl.ProductLevelID, Max(pl.ProductLevelCode) as ShopCode, Max(pl.ProductLevelName) as ShopName, " & _
-                "Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                "Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice From SessionOrderDetailTemp" & sessionComID & " sd, " & _
                 "Products p, ProductDept pd, ProductGroup pg, ProductLevel pl " & _
                 "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                 "sd.ShopID = pl.ProductLevelID " & whereSQL & _
@@ -734,7 +734,7 @@ Class SessionReportSQL
         sqlCmd = "Select IF (pt.IsDisplayNameByOriginalPayType <> 0 AND pd.SmartCardType <> 0, pd.SmartCardType, pt.TypeID) as TypeID, " & _
                  " pt.PayType as PayTypeName, pt.IsSale, pt.ConvertPayTypeTo, Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as TotalPayPrice, " & _
                  " Count(*) as NoOfPay " & strComputerIDSelectSQL & _
-                "From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd, PayType pt, PayDetail pd " & _
+                "From SessionTransactionDetailTemp" & sessionComID & " sd, PayType pt, PayDetail pd " & _
                 "Where sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID AND " & _
                 " pd.PayTypeID = pt.TypeID " & whereSQL & _
                 "Group by pt.TypeID, pt.PayType, pt.IsSale " & strComputerIDGroupSQL & _
@@ -763,7 +763,7 @@ Class SessionReportSQL
                   "Sum(ExcludeVAT) as ExcludeVAT, Sum(ServiceCharge) as ServiceCharge, Sum(ServiceChargeVAT) as ServiceChargeVAT, " & _
                   " Sum(ReceiptPayPrice) as ReceiptPayPrice, Sum(ReceiptSalePrice) as ReceiptSalePrice, Sum(ReceiptDiscount) as ReceiptDiscount, " & _
                   " Sum(OtherIncome) as OtherIncome, Sum(OtherIncomeVAT) as OtherIncomeVAT, Sum(TransactionExemptVAT) as TransactionExemptVAT, " & _
-                  " Max(ServiceChargePercent) as ServiceChargePercent, Max(VATPercent) as VATPercent From SessionTransactionDetailTemp" & CStr(sessionComID) & _
+                  " Max(ServiceChargePercent) as ServiceChargePercent, Max(VATPercent) as VATPercent From SessionTransactionDetailTemp" & sessionComID & _
                   strWhereSQL
         If isGroupBySaleMode = True Then
             sqlCmd = sqlCmd & " Group By SaleMode Order By SaleMode "
@@ -784,7 +784,7 @@ Class SessionReportSQL
         End If
 
         sqlCmd = "Select sd.SaleMode, Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as TotalPayPrice, " & _
-                "Count(*) as NoOfPay From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd, PayDetail pd " & _
+                "Count(*) as NoOfPay From SessionTransactionDetailTemp" & sessionComID & " sd, PayDetail pd " & _
                 "Where sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID " & whereSQL & _
                 "Group by sd.SaleMode Order by sd.SaleMode "
 
@@ -805,7 +805,7 @@ Class SessionReportSQL
             whereSQL = whereSQL & " AND dt.ComputerID = ot.SessionComputerID "
         End If
         sqlCmd = "Select dt.DocumentTypeHeader, ot.ReceiptYear, ot.ReceiptMonth, Max(ReceiptID) as MaxReceiptID, " & _
-                 "Min(ReceiptID) as MinReceiptID From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, DocumentType dt " & _
+                 "Min(ReceiptID) as MinReceiptID From SessionTransactionDetailTemp" & sessionComID & " ot, DocumentType dt " & _
                  "Where ot.DocType = dt.DocumentTypeID AND dt.LangID = 1 AND ot.ReceiptYear <> 0 AND ot.ReceiptMonth <> 0 " & _
                   whereSQL & _
                   "Group By dt.DocumentTypeHeader, ot.ReceiptYear, ot.ReceiptMonth "
@@ -820,7 +820,7 @@ Class SessionReportSQL
         Dim sqlCmd As String
         Dim newtransStatus As String = transStatus & ", " & voidTransStatus
 
-        sqlCmd = "Select s.*, c.POSFunction From Session s, SessionDetailTemp" & CStr(sessionComID) & " sd, ComputerName c " & _
+        sqlCmd = "Select s.*, c.POSFunction From Session s, SessionDetailTemp" & sessionComID & " sd, ComputerName c " & _
                         " Where s.SessionID = sd.SessionID AND s.ComputerID = sd.ComputerID AND s.ComputerID = c.ComputerID "
         Dim dtSessionDetail As DataTable = dbUtil.List(sqlCmd, objCnn)
         If dtSessionDetail.Rows.Count = 0 Then
@@ -912,7 +912,7 @@ Class SessionReportSQL
                                                           ByVal voidTransStatus As String) As DataTable
         Dim sqlCmd As String
         sqlCmd = "Select sd.TransactionID, sd.ComputerID, Sum(sd.Amount) as TotalAmount, " & _
-                "Sum(sd.SalePrice) as TotalSalePrice From SessionOrderDetailTemp" & CStr(sessionComID) & " sd Where " & _
+                "Sum(sd.SalePrice) as TotalSalePrice From SessionOrderDetailTemp" & sessionComID & " sd Where " & _
                  "sd.TransactionStatusID IN (" & voidTransStatus & ") Group By sd.TransactionID, sd.ComputerID "
         Return dbUtil.List(sqlCmd, objCnn)
     End Function
@@ -927,7 +927,7 @@ Class SessionReportSQL
         Else
             whereSQL = whereSQL & " AND dt.ComputerID = ot.SessionComputerID "
         End If
-        sqlCmd = "Select dt.DocumentTypeHeader, ot.*, 0.0 as TransactionPrice From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, DocumentType dt " & _
+        sqlCmd = "Select dt.DocumentTypeHeader, ot.*, 0.0 as TransactionPrice From SessionTransactionDetailTemp" & sessionComID & " ot, DocumentType dt " & _
                  "Where ot.DocType = dt.DocumentTypeID AND dt.LangID = 1 AND ot.ReceiptYear <> 0 AND ot.ReceiptMonth <> 0 " & whereSQL & _
                  "Order By dt.DocumentTypeHeader, ot.ReceiptYear, ot.ReceiptMonth, ot.ReceiptID "
 
@@ -948,32 +948,32 @@ Class SessionReportSQL
         End If
 
         'Step 1: store the data into Temp table
-        sqlCmd = "Drop Table If Exists SessionPayByCreditCardDetail" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionPayByCreditCardDetail" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
-        sqlCmd = "Create Table If Not Exists SessionPayByCreditCardDetail" & CStr(sessionComID) & " (" & _
+        sqlCmd = "Create Table If Not Exists SessionPayByCreditCardDetail" & sessionComID & " (" & _
                     "CreditCardType int Not Null, " & _
                     "BankNameID int Not Null, " & _
                     "TotalAmount decimal(18,4) NOT NULL, " & _
                     " NoCard int NOT NULL); "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
-        sqlCmd = "Insert INTO SessionPayByCreditCardDetail" & CStr(sessionComID) & _
+        sqlCmd = "Insert INTO SessionPayByCreditCardDetail" & sessionComID & _
                     "(CreditCardType, BankNameID, " & _
                     " TotalAmount, NoCard) Select pd.CreditCardType, pd.BankName," & _
-                 " Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as Amount, Count(*) as NoCard From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd, " & _
+                 " Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as Amount, Count(*) as NoCard From SessionTransactionDetailTemp" & sessionComID & " sd, " & _
                  "PayDetail pd Where sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID AND  " & _
                  "pd.PayTypeID = 2 " & whereSQL & _
                  "Group by pd.CreditCardType, pd.BankName "
         dbUtil.sqlExecute(sqlCmd, objCnn)
         ''Step 2: Get From SessionPayByCreditCardDetail
         sqlCmd = "Select sp.CreditCardType as CCTypeID, cct.CreditCardType, sp.BankNameID, b.BankName, " & _
-                 " Sum(sp.TotalAmount) as TotalPrice, Sum(NoCard) as NoCard From SessionPayByCreditCardDetail" & CStr(sessionComID) & " sp LEFT OUTER JOIN CreditCardType cct ON " & _
+                 " Sum(sp.TotalAmount) as TotalPrice, Sum(NoCard) as NoCard From SessionPayByCreditCardDetail" & sessionComID & " sp LEFT OUTER JOIN CreditCardType cct ON " & _
                  " sp.CreditCardType = cct.CCTypeID LEFT OUTER JOIN BankName b ON " & _
                  " sp.BankNameID = b.BankNameID Group by sp.CreditCardType, cct.CreditCardtype, sp.BankNameID, b.BankName Order by sp.CreditCardType, sp.BankNameID "
         dtReceiptCreditCard = dbUtil.List(sqlCmd, objCnn)
         ''Step 3: Delete SessionPayByCreditCardDetail Table
-        sqlCmd = "Drop Table If Exists SessionPayByCreditCardDetail" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists SessionPayByCreditCardDetail" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objCnn)
         Return dtReceiptCreditCard
     End Function
@@ -991,7 +991,7 @@ Class SessionReportSQL
 
         sqlCmd = "Select s.StaffCode, s.StaffFirstName, s.StaffLastName, " & _
                  "Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as TotalPrice, " & _
-                 " Count(*) as NoReceipt From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd " & _
+                 " Count(*) as NoReceipt From SessionTransactionDetailTemp" & sessionComID & " sd " & _
                  "INNER JOIN PayDetail pd ON sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID " & _
                  " LEFT OUTER JOIN Staffs s ON sd.PaidStaffID = s.StaffID Where pd.PayTypeID = 1 " & whereSQL & _
                  "Group by s.StaffCode, s.StaffFirstName, s.StaffLastName Order By StaffCode, StaffFirstName "
@@ -1022,7 +1022,7 @@ Class SessionReportSQL
             whereSQL = " "
         End If
         sqlCmd = "Select pd.TransactionID, pd.ComputerID, sd.ReceiptPayPrice, pd.PayTypeID, " & _
-                 " Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ") as Amount, pd.PaidByName From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd, PayDetail pd " & _
+                 " Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ") as Amount, pd.PaidByName From SessionTransactionDetailTemp" & sessionComID & " sd, PayDetail pd " & _
                  "Where sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID AND " & _
                  " pd.PayTypeID IN (" & strPayTypeID & ") " & whereSQL & _
                  "Order by pd.PayTypeID, pd.PaidByName "
@@ -1048,7 +1048,7 @@ Class SessionReportSQL
         End If
         sqlCmd = "Select Sum(sd.OtherPercentDiscount) as OtherPercentDiscount, Sum(sd.EachProductOtherDiscount) as EachProductOtherDiscount, " & _
                      " Sum(VoucherDiscount) as VoucherDiscount,  Sum(MemberDiscount) as MemberDiscount, Sum(StaffDiscount) as StaffDiscount, Sum(CouponDiscount) as CouponDiscount, " & _
-                     " Sum(PricePromotionDiscount + NormalPricePromotionDiscount) as PricePromotionDiscount From SessionOrderDetailTemp" & CStr(sessionComID) & " sd " & whereSQL
+                     " Sum(PricePromotionDiscount + NormalPricePromotionDiscount) as PricePromotionDiscount From SessionOrderDetailTemp" & sessionComID & " sd " & whereSQL
         Return dbUtil.List(sqlCmd, objCnn)
     End Function
 
@@ -1073,7 +1073,7 @@ Class SessionReportSQL
                                     "Where pp.PriceGroupID = ps.PriceGroupID AND ps.ShopID = " & shopID & " AND pp.Deleted = 0 AND " & _
                                     " pp.Activated = 1 AND pp.PriceFromDate <= " & sessionDate & " AND " & _
                                     " (pp.PriceToDate >= " & sessionDate & " OR pp.PriceToDate IS NULL) " & _
-                                    " UNION Select Distinct PriceGroupID From SessionPromotionTemp" & CStr(sessionComID) & " Where PriceGroupID <> 0 "
+                                    " UNION Select Distinct PriceGroupID From SessionPromotionTemp" & sessionComID & " Where PriceGroupID <> 0 "
             dtPromotion = dbUtil.List(sqlCmd, objCnn)
             Dim i As Integer
             For i = 0 To dtPromotion.Rows.Count - 1
@@ -1086,20 +1086,20 @@ Class SessionReportSQL
             End If
 
             sqlCmd = "Select pp.PriceGroupID, pp.PromotionPriceName as PromotionName, sp.OrderingNo, " & _
-                    " Sum(PromotionDiscount) as PromotionDiscount, 0 as OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From PromotionPriceGroup pp LEFT OUTER JOIN SessionPromotionTemp" & CStr(sessionComID) & " sp ON " & _
+                    " Sum(PromotionDiscount) as PromotionDiscount, 0 as OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From PromotionPriceGroup pp LEFT OUTER JOIN SessionPromotionTemp" & sessionComID & " sp ON " & _
                     " sp.PriceGroupID = pp.PriceGroupID AND sp.PriceGroupID <> 0 " & whereSQL & _
                     "Where pp.PriceGroupID IN (" & strPromotionIDForQuery & ") " & _
                     "Group by pp.PriceGroupID, pp.PromotionPriceName, sp.OrderingNo "
         Else
             sqlCmd = "Select pp.PriceGroupID, pp.PromotionPriceName as PromotionName, sp.OrderingNo, " & _
-                    " Sum(PromotionDiscount) as PromotionDiscount, 0 as OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From SessionPromotionTemp" & CStr(sessionComID) & " sp , PromotionPriceGroup pp " & _
+                    " Sum(PromotionDiscount) as PromotionDiscount, 0 as OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From SessionPromotionTemp" & sessionComID & " sp , PromotionPriceGroup pp " & _
                     "Where sp.PriceGroupID = pp.PriceGroupID AND sp.PriceGroupID <> 0 " & whereSQL & _
                     "Group by pp.PriceGroupID, pp.PromotionPriceName, sp.OrderingNo "
         End If
 
         sqlCmd = sqlCmd & " UNION Select sp.PriceGroupID, 'Other' as PromotionName, sp.OrderingNo, " & _
                 "Sum(PromotionDiscount) as PromotionDiscount, " & _
-                " sp.OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From SessionPromotionTemp" & CStr(sessionComID) & " sp  " & _
+                " sp.OtherPercentDiscount, Sum(PromotionCount) as PromotionCount From SessionPromotionTemp" & sessionComID & " sp  " & _
                  "Where sp.PriceGroupID = 0 " & whereSQL & _
                  "Group by sp.PriceGroupID, sp.OtherPercentDiscount, sp.OrderingNo Order by OrderingNo, PromotionName, OtherPercentDiscount "
         Return dbUtil.List(sqlCmd, objCnn)
@@ -1121,7 +1121,7 @@ Class SessionReportSQL
 
         sqlCmd = "Select pt.TypeID, pt.PayType as PayTypeName, Sum(Round(pc.PayAmount, " & noDecimalDigitForCalculatePrice & ")) as TotalPayPrice, " & _
                 " Count(*) as NoOfPay " & strComputerIDSelectSQL & _
-                "From PayType pt, PayByCreditMoney pc, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                "From PayType pt, PayByCreditMoney pc, SessionDetailTemp" & sessionComID & " sd " & _
                 "Where pc.SessionID = sd.SessionID AND pc.CloseComputerID = sd.ComputerID AND  " & _
                 "pc.PayTypeID = pt.TypeID AND pc.CreditMoneyStatusID = 2 " & _
                 "Group by pt.TypeID, pt.PayType " & strComputerIDGroupSQL & _
@@ -1154,7 +1154,7 @@ Class SessionReportSQL
                 End If
                 sqlCmd = "Select pt.TypeID, pt.PayType as PayTypeName, Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as TotalPayPrice, " & _
                 "Count(*) as NoOfPay " & strComputerIDSelectSQL & _
-                   "From PayType pt, PayDetail pd, DepositTransaction dp, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                   "From PayType pt, PayDetail pd, DepositTransaction dp, SessionDetailTemp" & sessionComID & " sd " & _
                    "Where dp.SessionID = sd.SessionID AND dp.CloseComputerID = sd.ComputerID AND  " & _
                    "pd.PayTypeID = pt.TypeID AND dp.TransactionID = pd.TransactionID AND dp.ComputerID = pd.ComputerID AND " & _
                    " pd.PayTypeID <> " & SC_PayTypeID.Deposit & whereSQL & _
@@ -1173,7 +1173,7 @@ Class SessionReportSQL
         End If
         sqlCmd = "Select pt.TypeID, pt.PayType as PayTypeName, Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & ")) as TotalPayPrice, " & _
                "Count(*) as NoOfPay " & strComputerIDSelectSQL & _
-                  "From PayType pt, PayDetail pd, DepositTransaction dp, OrderTransaction ot, SessionDetailTemp" & CStr(sessionComID) & " sd " & _
+                  "From PayType pt, PayDetail pd, DepositTransaction dp, OrderTransaction ot, SessionDetailTemp" & sessionComID & " sd " & _
                   "Where ot.SessionID = sd.SessionID AND ot.CloseComputerID = sd.ComputerID AND " & _
                   " ot.TransactionID = dp.TransactionID AND ot.ComputerID = dp.ComputerID AND " & _
                   " pd.PayTypeID = pt.TypeID AND dp.TransactionID = pd.TransactionID AND dp.ComputerID = pd.ComputerID AND " & _
@@ -1202,7 +1202,7 @@ Class SessionReportSQL
             strFieldGroup = strFieldGroup & ", ec.CurrencyFormat "
         End If
         sqlCmd = "Select ec.CurrencyID, ec.CurrencyName, pd.ExchangeRate, pd.MainCurrencyRatio, Sum(Round(pd.FromCurrencyPrice, " & noDecimalDigitForCalculatePrice & ")) as TotalCurrencyPrice, " & _
-                " Count(*) as NoOfPay " & strFieldSelect & "From SessionTransactionDetailTemp" & CStr(sessionComID) & " sd, " & _
+                " Count(*) as NoOfPay " & strFieldSelect & "From SessionTransactionDetailTemp" & sessionComID & " sd, " & _
                 "ExchangeRate_Currency ec, PayDetail pd Where sd.TransactionID = pd.TransactionID AND sd.ComputerID = pd.ComputerID AND  " & _
                 "pd.FromCurrencyID = ec.CurrencyID AND pd.FromCurrencyID <> 0 " & whereSQL & _
                 "Group by ec.CurrencyID, ec.CurrencyName, pd.ExchangeRate, pd.MainCurrencyRatio " & _
@@ -1262,7 +1262,7 @@ Class SessionReportSQL
         sqlCmd = "Select dt.DocumentTypeHeader, ot.ReceiptYear, ot.ReceiptMonth, ot.ReceiptID, " & _
                  " Round(ot.ReceiptPayPrice, " & noDecimalDigitForCalculatePrice & ") as CloneTotalPayPrice, " & _
                  " Round(ot2.ReceiptPayPrice, " & noDecimalDigitForCalculatePrice & ") as OriginalPayPrice " & _
-                    "From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, HistoryOfCreateTransactionFromVoidTransaction h, OrderTransaction ot2, " & _
+                    "From SessionTransactionDetailTemp" & sessionComID & " ot, HistoryOfCreateTransactionFromVoidTransaction h, OrderTransaction ot2, " & _
                     " DocumentType dt Where ot.TransactionID = h.TransactionID AND ot.ComputerID = h.ComputerID AND  " & _
                     "ot.TransactionStatusID IN (" & transStatus & ") AND " & _
                     "h.FromVoidTransactionID = ot2.TransactionID AND  " & _
@@ -1279,26 +1279,26 @@ Class SessionReportSQL
                                                         noDecimalDigitForCalculatePrice As Integer) As DataTable
         Dim isIncomeTableExist As Boolean = HasFieldInDataTable(dtOrderTransactionField, "OtherIncome")
         Dim sqlCmd As String
-        sqlCmd = "Drop Table If Exists PreviousSessionDetail" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionDetail" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionDetail" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionDetail" & comID & " (" & _
                     "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null, " & _
                     "OpenSessionDateTime datetime, " & _
                     "CloseSessionDateTime datetime); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionDetail" & CStr(comID) & "(SessionID, SessionComputerID, " & _
+        sqlCmd = "Insert INTO PreviousSessionDetail" & comID & "(SessionID, SessionComputerID, " & _
                     "OpenSessionDateTime, CloseSessionDateTime) Select SessionID, ComputerID, OpenSessionDateTime, CloseSessionDateTime " & _
                     "From Session Where SessionID <> " & currentSessionID & " AND ComputerID = " & comID & " AND " & _
                     " ProductLevelID = " & sessionShopID & " AND SessionDate = " & sessionDate
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionTransactionDetail" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionTransactionDetail" & comID & " (" & _
                    "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null, " & _
                     "TransactionID int NOT NULL, " & _
@@ -1309,7 +1309,7 @@ Class SessionReportSQL
                     "TransactionExcludeVAT decimal(18,4) ); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "ALTER TABLE PreviousSessionTransactionDetail" & CStr(comID) & " ADD INDEX PreviousSessionTransTempIndex (TransactionID, ComputerID);"
+        sqlCmd = "ALTER TABLE PreviousSessionTransactionDetail" & comID & " ADD INDEX PreviousSessionTransTempIndex (TransactionID, ComputerID);"
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
         Dim strIncomeSelect As String
@@ -1318,137 +1318,137 @@ Class SessionReportSQL
         Else
             strIncomeSelect = ", 0 as Income "
         End If
-        sqlCmd = "Insert INTO PreviousSessionTransactionDetail" & CStr(comID) & "(SessionID, SessionComputerID, " & _
+        sqlCmd = "Insert INTO PreviousSessionTransactionDetail" & comID & "(SessionID, SessionComputerID, " & _
                   "TransactionID, ComputerID,  OtherAmountDiscount, ServiceCharge, OtherIncome, TransactionExcludeVAT) " & _
                     " Select ps.SessionID, ps.SessionComputerID, ot.TransactionID, ot.ComputerID,  " & _
                     " Round(ot.OtherAmountDiscount, " & noDecimalDigitForCalculatePrice & "), "
         sqlCmd = sqlCmd & " (Round(ServiceCharge, " & noDecimalDigitForCalculatePrice & ") + Round(ServiceChargeVAT, " & noDecimalDigitForCalculatePrice & "))" & _
                     strIncomeSelect & _
                     ", Round(ot.TransactionExcludeVAT, " & noDecimalDigitForCalculatePrice & ")  " & _
-                    " From PreviousSessionDetail" & CStr(comID) & " ps, OrderTransaction ot  " & _
+                    " From PreviousSessionDetail" & comID & " ps, OrderTransaction ot  " & _
                     "Where ot.TransactionStatusID = " & "2" & " AND " & _
                     "ps.SessionID = ot.SessionID AND  " & _
                   "  ot.CloseComputerID = ps.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionAdditionalPrice" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionAdditionalPrice" & comID & " (" & _
                     "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null, " & _
                     "AdditionalPrice decimal(18,4)); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionAdditionalPrice" & CStr(comID) & "(SessionID, SessionComputerID, " & _
+        sqlCmd = "Insert INTO PreviousSessionAdditionalPrice" & comID & "(SessionID, SessionComputerID, " & _
                     "AdditionalPrice)  Select SessionID, SessionComputerID,  " & _
                     " Sum(ServiceCharge + TransactionExcludeVAT - OtherAmountDiscount + OtherIncome) " & _
-                    " From PreviousSessionTransactionDetail" & CStr(comID) & " " & _
+                    " From PreviousSessionTransactionDetail" & comID & " " & _
                     " Group by SessionID, SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionSummary" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionSummary" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionSummary" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionSummary" & comID & " (" & _
                     "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null, " & _
                     "TotalPrice decimal(18,4), " & _
                     "SalePrice decimal(18,4)); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionSummary" & CStr(comID) & " Select pt.SessionID, pt.SessionComputerID,   " & _
-                    "Sum(Round(odd.TotalPrice, " & noDecimalDigitForCalculatePrice & ")), Sum(Round(odd.SalePrice, " & noDecimalDigitForCalculatePrice & "))  From PreviousSessionTransactionDetail" & CStr(comID) & " pt, " & _
+        sqlCmd = "Insert INTO PreviousSessionSummary" & comID & " Select pt.SessionID, pt.SessionComputerID,   " & _
+                    "Sum(Round(odd.TotalPrice, " & noDecimalDigitForCalculatePrice & ")), Sum(Round(odd.SalePrice, " & noDecimalDigitForCalculatePrice & "))  From PreviousSessionTransactionDetail" & comID & " pt, " & _
                     "OrderDetail od, OrderDiscountDetail odd  Where pt.TransactionID = od.TransactionID AND pt.ComputerID = od.ComputerID AND    " & _
                     "od.OrderDetailID = odd.OrderDetailID AND od.TransactionID = odd.TransactionID AND    " & _
                     "od.ComputerID = odd.ComputerID AND od.OrderStatusID IN (1,5) AND    " & _
                     "od.ProductSetType NOT IN (-1,-3)  Group by pt.SessionID, pt.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionPayment" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionPayment" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionPayment" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionPayment" & comID & " (" & _
                     "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null, " & _
                     "PaymentPrice decimal(18,4)); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionPayment" & CStr(comID) & " Select pt.SessionID, pt.SessionComputerID, " & _
-                    "Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & "))  From PreviousSessionTransactionDetail" & CStr(comID) & " pt, " & _
+        sqlCmd = "Insert INTO PreviousSessionPayment" & comID & " Select pt.SessionID, pt.SessionComputerID, " & _
+                    "Sum(Round(pd.Amount, " & noDecimalDigitForCalculatePrice & "))  From PreviousSessionTransactionDetail" & comID & " pt, " & _
                     "PayDetail pd  Where pt.TransactionID = pd.TransactionID AND pt.ComputerID = pd.ComputerID  Group by pt.SessionID, pt.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
         If hasTSCFeature = False Then
 
             sqlCmd = "Select psd.SessionID, psd.SessionComputerID, psd.OpenSessionDateTime, psd.CloseSessionDateTime, " & _
-                    " pss.TotalPrice, pss.SalePrice, psa.AdditionalPrice, ppd.PaymentPrice From PreviousSessionDetail" & CStr(comID) & " psd, PreviousSessionSummary" & CStr(comID) & " pss, " & _
-                    " PreviousSessionAdditionalPrice" & CStr(comID) & " psa, PreviousSessionPayment" & CStr(comID) & " ppd Where psd.SessionID = pss.SessionID AND " & _
+                    " pss.TotalPrice, pss.SalePrice, psa.AdditionalPrice, ppd.PaymentPrice From PreviousSessionDetail" & comID & " psd, PreviousSessionSummary" & comID & " pss, " & _
+                    " PreviousSessionAdditionalPrice" & comID & " psa, PreviousSessionPayment" & comID & " ppd Where psd.SessionID = pss.SessionID AND " & _
                     "psd.SessionComputerID = pss.SessionComputerID AND  psa.SessionID = pss.SessionID AND " & _
                     "psa.SessionComputerID = pss.SessionComputerID AND  psa.SessionID = ppd.SessionID AND " & _
                     "psa.SessionComputerID = ppd.SessionComputerID Order by psd.OpenSessionDateTime, psd.SessionID, psd.SessionComputerID "
             Dim dtTemp As DataTable = dbUtil.List(sqlCmd, objcnn)
-            sqlCmd = "Drop Table If Exists PreviousSessionDetail" & CStr(comID) & "; "
+            sqlCmd = "Drop Table If Exists PreviousSessionDetail" & comID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
-            sqlCmd = "Drop Table If Exists PreviousSessionSummary" & CStr(comID) & "; "
+            sqlCmd = "Drop Table If Exists PreviousSessionSummary" & comID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
-            sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & CStr(comID) & "; "
+            sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & comID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
-            sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & CStr(comID) & "; "
+            sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & comID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
-            sqlCmd = "Drop Table If Exists PreviousSessionPayment" & CStr(comID) & "; "
+            sqlCmd = "Drop Table If Exists PreviousSessionPayment" & comID & "; "
             dbUtil.sqlExecute(sqlCmd, objcnn)
 
             Return dtTemp
         End If
 
         ' special logic for getting the TSC purse reload amount
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurse" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurse" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssuePurse" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssuePurse" & comID & " (" & _
                   "SessionID int Not Null,   " & _
                   "SessionComputerID int NOT NULL, " & _
                   "TSCPurseAmount decimal(18,4) NULL DEFAULT '0'); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionTSCIssuePurse" & CStr(comID) & "(SessionID, SessionComputerID, TSCPurseAmount) " & _
+        sqlCmd = "Insert INTO PreviousSessionTSCIssuePurse" & comID & "(SessionID, SessionComputerID, TSCPurseAmount) " & _
                     "Select sd.SessionID, sd.SessionComputerID, Sum(Round(ReloadPurseAmount,"
-        sqlCmd = sqlCmd & noDecimalDigitForCalculatePrice & ")) From PreviousSessionDetail" & CStr(comID) & " sd, " & _
+        sqlCmd = sqlCmd & noDecimalDigitForCalculatePrice & ")) From PreviousSessionDetail" & comID & " sd, " & _
                    "TSC_PurseReloadFill tf Where sd.SessionID = tf.POS_SessionID AND sd.SessionComputerID = tf.ComputerID " & _
                    "Group by sd.SessionID, sd.SessionComputerID "
         sqlCmd = sqlCmd & " UNION Select sd.SessionID, sd.SessionComputerID,"
-        sqlCmd = sqlCmd & " - Sum(Round(CancelPurseAmount, " & noDecimalDigitForCalculatePrice & ")) From PreviousSessionDetail" & CStr(comID) & " sd, " & _
+        sqlCmd = sqlCmd & " - Sum(Round(CancelPurseAmount, " & noDecimalDigitForCalculatePrice & ")) From PreviousSessionDetail" & comID & " sd, " & _
                     "TSC_PurseReloadCancel tf Where sd.SessionID = tf.POS_SessionID AND sd.SessionComputerID = tf.ComputerID " & _
                     "Group by sd.SessionID, sd.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurseSummary" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurseSummary" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssuePurseSummary" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssuePurseSummary" & comID & " (" & _
                   "SessionID int Not Null,   " & _
                   "SessionComputerID int NOT NULL, " & _
                   "TSCPurseAmount decimal(18,4) NULL DEFAULT '0' ); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionTSCIssuePurseSummary" & CStr(comID) & "(SessionID, SessionComputerID,TSCPurseAmount) " & _
-                    "Select sd.SessionID, sd.SessionComputerID, Sum(ip.TSCPurseAmount) From PreviousSessionDetail" & CStr(comID) & " sd LEFT OUTER JOIN " & _
-                    "PreviousSessionTSCIssuePurse" & CStr(comID) & " ip ON sd.SessionID = ip.SessionID AND sd.SessionComputerID = ip.SessionComputerID " & _
+        sqlCmd = "Insert INTO PreviousSessionTSCIssuePurseSummary" & comID & "(SessionID, SessionComputerID,TSCPurseAmount) " & _
+                    "Select sd.SessionID, sd.SessionComputerID, Sum(ip.TSCPurseAmount) From PreviousSessionDetail" & comID & " sd LEFT OUTER JOIN " & _
+                    "PreviousSessionTSCIssuePurse" & comID & " ip ON sd.SessionID = ip.SessionID AND sd.SessionComputerID = ip.SessionComputerID " & _
                     "Group by sd.SessionID, sd.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
         'tsc buy coupon
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssueCoupon" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssueCoupon" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssueCoupon" & CStr(comID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionTSCIssueCoupon" & comID & " (" & _
                   "SessionID int Not Null,   " & _
                   "SessionComputerID int Not Null, " & _
                   "TSCCouponAmount decimal(18,4) NULL DEFAULT '0'); "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Insert INTO PreviousSessionTSCIssueCoupon" & CStr(comID) & "(SessionID, SessionComputerID, TSCCouponAmount) " & _
-                            "Select sd.SessionID, sd.SessionComputerID, Sum(TotalAmount) From PreviousSessionDetail" & CStr(comID) & " sd LEFT OUTER JOIN " & _
+        sqlCmd = "Insert INTO PreviousSessionTSCIssueCoupon" & comID & "(SessionID, SessionComputerID, TSCCouponAmount) " & _
+                            "Select sd.SessionID, sd.SessionComputerID, Sum(TotalAmount) From PreviousSessionDetail" & comID & " sd LEFT OUTER JOIN " & _
                     "TSC_BuyECoupon tf ON  sd.SessionID = tf.POS_SessionID AND sd.SessionComputerID = tf.POS_ComputerID " & _
                     "Group by sd.SessionID, sd.SessionComputerID "
         dbUtil.sqlExecute(sqlCmd, objcnn)
@@ -1456,9 +1456,9 @@ Class SessionReportSQL
         sqlCmd = "Select psd.SessionID, psd.SessionComputerID, psd.OpenSessionDateTime, psd.CloseSessionDateTime, " & _
                  " pss.TotalPrice, pss.SalePrice, psa.AdditionalPrice, ppd.PaymentPrice, " & _
                  " tscp.TSCPurseAmount, tscc.TSCCouponAmount " & _
-                 "From PreviousSessionDetail" & CStr(comID) & " psd, PreviousSessionSummary" & CStr(comID) & " pss, " & _
-                    " PreviousSessionAdditionalPrice" & CStr(comID) & " psa, PreviousSessionPayment" & CStr(comID) & " ppd, " & _
-                    " PreviousSessionTSCIssuePurseSummary" & CStr(comID) & " tscp, PreviousSessionTSCIssueCoupon" & CStr(comID) & " tscc " & _
+                 "From PreviousSessionDetail" & comID & " psd, PreviousSessionSummary" & comID & " pss, " & _
+                    " PreviousSessionAdditionalPrice" & comID & " psa, PreviousSessionPayment" & comID & " ppd, " & _
+                    " PreviousSessionTSCIssuePurseSummary" & comID & " tscp, PreviousSessionTSCIssueCoupon" & comID & " tscc " & _
                   "Where psd.SessionID = pss.SessionID AND " & _
                     "psd.SessionComputerID = pss.SessionComputerID AND  psa.SessionID = pss.SessionID AND " & _
                     "psa.SessionComputerID = pss.SessionComputerID AND  psa.SessionID = ppd.SessionID AND " & _
@@ -1468,22 +1468,22 @@ Class SessionReportSQL
                     "Order by psd.OpenSessionDateTime, psd.SessionID, psd.SessionComputerID "
 
         Dim dtResult As DataTable = dbUtil.List(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionDetail" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionDetail" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionSummary" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionSummary" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTransactionDetail" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionAdditionalPrice" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionPayment" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionPayment" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurseSummary" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurseSummary" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurse" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssuePurse" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssueCoupon" & CStr(comID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionTSCIssueCoupon" & comID & "; "
         dbUtil.sqlExecute(sqlCmd, objcnn)
 
         Return dtResult
@@ -1505,7 +1505,6 @@ Class SessionReportSQL
                                                             ByVal notIncludeCashoutType As String,
                                                             isGroupByComputer As Boolean, noDecimalDigitForCalculatePrice As Integer) As DataTable
         Dim transStatus As String = " (2) "
-        Dim orderStatus As String = " (1,5) "
         Dim sqlCmd As String
 
         Dim whereSQL As String
@@ -1515,30 +1514,30 @@ Class SessionReportSQL
             whereSQL = " "
         End If
         Dim dtStructure As DataTable
-        Dim incomeExist As Boolean
+        Dim hasCashOutAmountField As Boolean
 
         dtStructure = GetTableInfo(dbUtil, objCnn, "CashOutOrderDetail")
-        incomeExist = HasFieldInDataTable(dtStructure, "CashOutAmount")
+        hasCashOutAmountField = HasFieldInDataTable(dtStructure, "CashOutAmount")
 
         Dim strCashOutOrderAmount As String
         strCashOutOrderAmount = ""
         If isGroupByProduct = False Then
             If displayAllCashInOut = False Then
-                If incomeExist = True Then
+                If hasCashOutAmountField = True Then
                     strCashOutOrderAmount = strCashOutOrderAmount & ", od.CashOutAmount as CashOutOrderAmount "
                 End If
                 sqlCmd = " Select ot.TransactionID, ot.ComputerID, od.OrderDetailID, od.ProductName, " & _
                         " Round(od.CashOutPrice, " & noDecimalDigitForCalculatePrice & ") as CashOutPrice, " & _
                         " od.CashOutType, ot.ShopID, ot.SessionID, od.OrderStatusID, ot.TransactionStatusID, " & _
                         " ot.CashMovement, ot.ComputerID as SessionComputerID, ot.CashOutDateTime " & strCashOutOrderAmount & _
-                        " From SessionDetailTemp" & CStr(sessionComID) & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
+                        " From SessionDetailTemp" & sessionComID & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
                         " Where ot.ComputerID = s.ComputerID AND ot.SessionID = s.SessionID AND " & _
                         " ot.TransactionStatusID IN " & transStatus & _
                         " AND ot.TransactionID = od.TransactionID AND " & _
                         " ot.ComputerID = od.ComputerID " & whereSQL & _
                         "Order by ot.CashMovement, od.ProductName, ot.CashOutDateTime "
             Else 'display all cash out product
-                If incomeExist = True Then
+                If hasCashOutAmountField = True Then
                     strCashOutOrderAmount = strCashOutOrderAmount & ", od.CashOutAmount as CashOutOrderAmount "
                 Else
                     strCashOutOrderAmount = strCashOutOrderAmount & ", 1 as CashOutOrderAmount "
@@ -1550,7 +1549,7 @@ Class SessionReportSQL
                          "Select ot.TransactionID, ot.ComputerID, od.OrderDetailID, od.ProductName, od.CashOutPrice, " & _
                          " od.CashOutType, ot.ShopID, ot.SessionID, od.OrderStatusID, ot.TransactionStatusID, " & _
                          " ot.CashMovement, od.ProductID, ot.CashOutDateTime " & strCashOutOrderAmount & _
-                         " From SessionDetailTemp" & CStr(sessionComID) & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
+                         " From SessionDetailTemp" & sessionComID & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
                          " Where ot.ComputerID = s.ComputerID AND ot.SessionID = s.SessionID AND " & _
                          " ot.TransactionStatusID IN " & transStatus & _
                          " AND ot.TransactionID = od.TransactionID AND " & _
@@ -1574,7 +1573,7 @@ Class SessionReportSQL
             sqlCmd = " Select od.ProductName, ot.CashMovement, od.OrderStatusID, ot.TransactionStatusID, " & _
                      " Sum(Round(od.CashOutPrice, " & noDecimalDigitForCalculatePrice & ")) as CashOutPrice, " & _
                      " Count(*) as CashOutAmount " & strCashOutOrderAmount & strComputerSelectSQL & _
-                        " From SessionDetailTemp" & CStr(sessionComID) & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
+                        " From SessionDetailTemp" & sessionComID & " s, CashOutOrderTransaction ot, CashOutOrderDetail od " & _
                         " Where ot.ComputerID = s.ComputerID AND ot.SessionID = s.SessionID AND " & _
                         " ot.TransactionStatusID IN " & transStatus & _
                         " AND ot.TransactionID = od.TransactionID AND " & _
@@ -1590,19 +1589,18 @@ Class SessionReportSQL
                                                       ByVal currentSessionID As Integer, ByVal sessionComID As Integer, _
                                                       ByVal sessionShopID As Integer, sessionDate As String, noDecimalDigitForCalculatePrice As Integer) As DataTable
         Dim transStatus As String = " (2) "
-        Dim orderStatus As String = " (1,5) "
 
         Dim sqlCmd As String
 
-        sqlCmd = "Drop Table If Exists PreviousSessionForCashInOut" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionForCashInOut" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
-        sqlCmd = "Create Table If Not Exists PreviousSessionForCashInOut" & CStr(sessionComID) & " (" & _
+        sqlCmd = "Create Table If Not Exists PreviousSessionForCashInOut" & sessionComID & " (" & _
                     "SessionID int Not Null,   " & _
                     "SessionComputerID int Not Null); "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
-        sqlCmd = "Insert INTO PreviousSessionForCashInOut" & CStr(sessionComID) & "(SessionID, SessionComputerID) " & _
+        sqlCmd = "Insert INTO PreviousSessionForCashInOut" & sessionComID & "(SessionID, SessionComputerID) " & _
              "Select SessionID, ComputerID From Session Where SessionID <> " & currentSessionID & " AND " & _
              "ComputerID = " & sessionComID & " AND " & _
                " ProductLevelID = " & sessionShopID & " AND SessionDate = " & sessionDate
@@ -1610,14 +1608,14 @@ Class SessionReportSQL
 
         sqlCmd = " Select ot.SessionID, ot.ComputerID, " & _
                 " Sum(Round(TotalCashOutPrice, " & noDecimalDigitForCalculatePrice & ") * ot.CashMovement) as TotalCashInOut " & _
-                " From PreviousSessionForCashInOut" & CStr(sessionComID) & " s, CashOutOrderTransaction ot " & _
+                " From PreviousSessionForCashInOut" & sessionComID & " s, CashOutOrderTransaction ot " & _
                 " Where ot.ComputerID = s.SessionComputerID AND ot.SessionID = s.SessionID AND " & _
                 " ot.TransactionStatusID IN " & transStatus & _
                 "Group by ot.SessionID, ot.ComputerID "
 
         Dim dtResult As DataTable
         dtResult = dbUtil.List(sqlCmd, objCnn)
-        sqlCmd = "Drop Table If Exists PreviousSessionForCashInOut" & CStr(sessionComID) & "; "
+        sqlCmd = "Drop Table If Exists PreviousSessionForCashInOut" & sessionComID & "; "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
         Return dtResult
@@ -1626,7 +1624,7 @@ Class SessionReportSQL
     Public Shared Function GetNumberPrintBillDetailInSession(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, _
                                                             ByVal sessionComID As Integer) As DataTable
         Dim sqlCmd As String
-        sqlCmd = "Select ot.SaleMode, Sum(NoPrintBillDetail) as TotalBillDetail From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot " & _
+        sqlCmd = "Select ot.SaleMode, Sum(NoPrintBillDetail) as TotalBillDetail From SessionTransactionDetailTemp" & sessionComID & " ot " & _
                  "Group By ot.SaleMode "
         Return dbUtil.List(sqlCmd, objCnn)
     End Function
@@ -1634,7 +1632,7 @@ Class SessionReportSQL
     Public Shared Function GetNumberRePrintBillDetailInSession(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, _
                                                        ByVal sessionComID As Integer) As DataTable
         Dim sqlCmd As String
-        sqlCmd = "Select Count(*) as TotalRePrintBillDetail From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, HistoryOfPrintBillDetail hp Where " & _
+        sqlCmd = "Select Count(*) as TotalRePrintBillDetail From SessionTransactionDetailTemp" & sessionComID & " ot, HistoryOfPrintBillDetail hp Where " & _
                  "ot.ComputerID = hp.ComputerID AND ot.TransactionID = hp.TransactionID AND  " & _
                 "hp.FrontFunctionID = " & FrontFunction.RePrintBillDetail
         Return dbUtil.List(sqlCmd, objCnn)
@@ -1644,7 +1642,7 @@ Class SessionReportSQL
                                                    ByVal sessionComID As Integer) As DataTable
         Dim sqlCmd As String
         sqlCmd = "Select Distinct ot.DocType, pt.TypeID, pt.PayTypeCode, pt.DisplayName " & _
-                 "From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, PayType pt, PaymentTypeMaterialDocument pm Where " & _
+                 "From SessionTransactionDetailTemp" & sessionComID & " ot, PayType pt, PaymentTypeMaterialDocument pm Where " & _
                  "pm.PayTypeID = pt.TypeID AND ot.DocType = pm.SaleDocumentTypeID AND  " & _
                  "ot.DocType NOT IN (" & DocumentType.CheckOut & ", " & DocumentType.CheckOutTemp & ")  Order By pt.DisplayName "
         Return dbUtil.List(sqlCmd, objCnn)
@@ -1667,7 +1665,7 @@ Class SessionReportSQL
                 sqlCmd = "Select pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, " & _
                          strGroupNameSQL & " as GroupName,  pl.ProductLevelID as ShopID, " & _
                          "pg.ProductGroupID as GroupID, pg.ProductGroupOrdering, " & strProductNameSQL & " as ProductName, p.ProductOrdering, " & _
-                         "sd.IsCreateVoucherCoupon, Sum(sd.Amount) as TotalAmount,  Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                         "sd.IsCreateVoucherCoupon, Sum(sd.Amount) as TotalAmount,  Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & sessionComID & " sd, " & _
                          "Products p, ProductDept pd,   ProductGroup pg, ProductLevel pl Where sd.ProductID = p.ProductID " & _
                          "AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                          "sd.ShopID = pl.ProductLevelID " & whereSQL & _
@@ -1679,7 +1677,7 @@ Class SessionReportSQL
                          strGroupNameSQL & " as GroupName,  pl.ProductLevelID as ShopID, " & _
                          "pg.ProductGroupID as GroupID, pg.ProductGroupOrdering,  '' as ProductName, 0 as ProductOrdering, " & _
                          "sd.IsCreateVoucherCoupon,  Sum(sd.Amount) as TotalAmount, " & _
-                         "Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                         "Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & sessionComID & " sd, " & _
                          "Products p, ProductDept pd, ProductGroup pg, ProductLevel pl " & _
                          "Where sd.ProductID = p.ProductID And p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND    " & _
                          "sd.ShopID = pl.ProductLevelID AND sd.IsCreateVoucherCoupon = " & IsFoodProduct.Product & whereSQL & _
@@ -1689,7 +1687,7 @@ Class SessionReportSQL
             sqlCmd = sqlCmd & " UNION Select pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, vd.VoucherTypeName as GroupName, " & _
                      " pl.ProductLevelID as ShopID, 0 as GroupID, 0 as ProductGroupOrdering, " & _
                      " '' as ProductName, 0 as ProductOrdering, sd.IsCreateVoucherCoupon, " & _
-                      " Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                      " Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & sessionComID & " sd, " & _
                          "VoucherDetail vd, ProductLevel pl " & _
                          "Where sd.VoucherTypeID = vd.VoucherTypeID And sd.IsCreateVoucherCoupon = " & IsFoodProduct.Voucher & " AND  " & _
                          "  sd.ShopID = pl.ProductLevelID " & whereSQL & _
@@ -1700,7 +1698,7 @@ Class SessionReportSQL
         Else
             sqlCmd = "Select pl.ProductLevelCode as ShopCode, pl.ProductLevelName as ShopName, pt.DisplayName, " & _
                     " Sum(sd.PaymentAmount) as TotalAmount," & _
-                     " Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                     " Sum(sd.TotalPoint) as TotalPoint From SessionRedeemOrderDetailTemp" & sessionComID & " sd, " & _
                         "PayType pt, ProductLevel pl " & _
                         "Where sd.IsCreateVoucherCoupon = " & IsFoodProduct.Redeem & " AND  " & _
                          "  sd.ShopID = pl.ProductLevelID AND sd.VoucherTypeID = pt.TypeID " & whereSQL & _
@@ -1729,7 +1727,7 @@ Class SessionReportSQL
                  strSummaryByGroupName & "  as GroupName, pg.ProductGroupID as GroupID,  " & _
                  "  Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPoint) as TotalPoint, " & _
                  "pl.ProductLevelName as ShopName " & _
-                 "From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,  " & _
+                 "From SessionRedeemOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,  " & _
                  " ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND  " & _
                  " sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 1 AND   " & _
@@ -1763,7 +1761,7 @@ Class SessionReportSQL
                  "pd.ProductDeptID as DeptID, " & strSummaryByGroupName & " as GroupName,   " & _
                  "pg.ProductGroupID as GroupID, Sum(sd.Amount) as TotalAmount,   " & _
                  "Sum(sd.TotalPoint) as TotalPoint, pl.ProductLevelName as ShopName " & _
-                 "From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,   " & _
+                 "From SessionRedeemOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,   " & _
                  "ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                  "sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 1 AND pd.PrintProductForSession = 1 AND   " & _
@@ -1795,7 +1793,7 @@ Class SessionReportSQL
                  strSummaryByGroupName & " as GroupName,   " & _
                  "pg.ProductGroupID as GroupID, Sum(sd.Amount) as TotalAmount,   " & _
                  "Sum(sd.TotalPoint) as TotalPoint, pl.ProductLevelName as ShopName " & _
-                 "From SessionRedeemOrderDetailTemp" & CStr(sessionComID) & " sd, Products p, ProductDept pd,   " & _
+                 "From SessionRedeemOrderDetailTemp" & sessionComID & " sd, Products p, ProductDept pd,   " & _
                  "ProductGroup pg, ProductLevel pl " & _
                  "Where sd.ProductID = p.ProductID AND p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND   " & _
                  "sd.ShopID = pl.ProductLevelID AND pg.PrintDeptForSession = 0 AND   " & _
@@ -1830,7 +1828,7 @@ Class SessionReportSQL
         Dim sqlCmd As String
         sqlCmd = "Select " & strGroupSQL &
                 " msct.DisplayName, msct.MappingTypeID, " & _
-                " Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice From SessionOrderDetailTemp" & CStr(sessionComID) & " sd, " & _
+                " Sum(sd.Amount) as TotalAmount, Sum(sd.TotalPrice) as TotalSalePrice From SessionOrderDetailTemp" & sessionComID & " sd, " & _
                 "Products p, ProductDept pd, ProductGroup pg, " & _
                 " ProductLevel pl, MappingSessionDataGroupCode msc, MappingSessionDataGroupCodeType msct " & _
                 "Where sd.ProductID = p.ProductID And p.ProductDeptID = pd.ProductDeptID AND pd.ProductGroupID = pg.ProductGroupID AND " & _
@@ -1879,7 +1877,7 @@ Class SessionReportSQL
                 "t.DisplayName, Sum(Round(oo.Income, " & noDecimalDigitForCalculatePrice & ")) as Income, " & _
                 "Sum(Round(oo.IncomeVAT, " & noDecimalDigitForCalculatePrice & ")) as IncomeVAT, " & _
                 selectNoOrAmountOfOtherIncome & _
-                "From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, OrderTransactionOtherIncomeDetail oo, OtherIncomeType t " & _
+                "From SessionTransactionDetailTemp" & sessionComID & " ot, OrderTransactionOtherIncomeDetail oo, OtherIncomeType t " & _
                 "Where ot.TransactionID = oo.TransactionID AND " & _
                 "ot.ComputerID = oo.ComputerID AND oo.IncomeTypeID = t.IncomeTypeID " & strWhereSQL & _
                  "Group by " & strSaleModeSelectSQL & " t.IncomeTypeID, t.DisplayName " & _
@@ -1899,7 +1897,7 @@ Class SessionReportSQL
                                                           ByVal sessionComID As Integer, _
                                                           ByVal transStatus As String) As DataTable
         Dim sqlCmd As String
-        sqlCmd = " Select q.QDDID, qd.QDDName, qo.OptionName, q.OptionID, Count(*) as NoQuestion From SessionTransactionDetailTemp" & CStr(sessionComID) & " ot, " & _
+        sqlCmd = " Select q.QDDID, qd.QDDName, qo.OptionName, q.OptionID, Count(*) as NoQuestion From SessionTransactionDetailTemp" & sessionComID & " ot, " & _
                  "QuestionDefineDetail q, QuestionDefineData qd, QuestionDefineOption qo Where ot.ComputerID = q.ComputerID AND " & _
                  "ot.TransactionID = q.TransactionID AND  " & _
                  "q.QDDID = qd.QDDID AND q.OptionID = qo.OptionID AND TransactionStatusID IN (" & transStatus & ") " & _
@@ -1942,7 +1940,7 @@ Class SessionReportSQL
                                                           ByVal sessionComputerID As Integer) As DataTable
         Dim sqlCmd As String
         sqlCmd = "Select Distinct sbd.*, dA.BankName as AccountBankName, dA.BankAccountNo, dA.BankDesp " & _
-                 "From SessionDetailTemp" & CStr(sessionComputerID) & " sd INNER JOIN SessionBankAccountLink sl " & _
+                 "From SessionDetailTemp" & sessionComputerID & " sd INNER JOIN SessionBankAccountLink sl " & _
                  " ON sd.SessionID = sl.SessionID AND sd.ComputerID = sl.ComputerID " & _
                  "INNER JOIN SessionBankAccountDetail sbd  " & _
                     "ON sbd.AccountID = sl.AccountID AND sbd.AccountShopID = sl.AccountShopID AND sbd.SubAccountID = 0 " & _
