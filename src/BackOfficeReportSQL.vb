@@ -171,8 +171,8 @@ Friend Class BackOfficeReportSQL
         ' Parsed before any query runs, so a bad list throws without touching the database.
         Dim paymentTypeIDs As String = ToIDListText(paymentType)
 
-        Dim strField As String = ""
-        Dim otherReceiptFieldText As String = StringForGetPayTypeNewField(DBUtil, objcnn, strField)
+        Dim payGroupFieldText As String = ""
+        Dim payTypeNewFieldText As String = StringForGetPayTypeNewField(DBUtil, objcnn, payGroupFieldText)
 
         Dim hasNonOtherReceipt As Boolean
         Dim hasOtherReceipt As Boolean
@@ -203,7 +203,7 @@ Friend Class BackOfficeReportSQL
             sql &= "IsDisplayNameByOriginalPayType, "
             sql &= " PayTypeFunction, 0 as IsReachMaxNoPayment, "
             sql &= " CanEditDeletePaymentInMultiple, PayTypeOrdering, ConvertPayTypeTo, EDCType "
-            sql &= otherReceiptFieldText
+            sql &= payTypeNewFieldText
             sql &= "From PayType Where TypeID IN ("
             sql &= paymentTypeIDs
             sql &= ") AND Deleted = 0 AND IsOtherReceipt = 0 "
@@ -219,7 +219,7 @@ Friend Class BackOfficeReportSQL
             sql &= " pt.IsDisplayNameByOriginalPayType, pt.PayTypeFunction, "
             sql &= " 0 as IsReachMaxNoPayment, "
             sql &= "pt.CanEditDeletePaymentInMultiple, pt.PayTypeOrdering, pt.ConvertPayTypeTo, pt.EDCType "
-            sql &= otherReceiptFieldText
+            sql &= payTypeNewFieldText
             sql &= "From PayType pt, PaymentTypeMaterialDocument pmd Where pt.TypeID IN ("
             sql &= paymentTypeIDs
             sql &= ") AND pt.Deleted = 0 AND  IsOtherReceipt = 1 AND pt.TypeID = pmd.PayTypeID "
@@ -248,7 +248,7 @@ Friend Class BackOfficeReportSQL
                 "0 as PayTypeFunction, " &
                 " 0 as IsReachMaxNoPayment, " &
                 "0 as CanEditDeletePaymentInMultiple, 0 as PayTypeOrdering, 0 as ConvertPayTypeTo, 0 as EDCType "
-        sql &= strField
+        sql &= payGroupFieldText
         ' Header rows check only PayType, so a group header can still appear when its
         ' other-receipt members are dropped by the document join above. Pay types in group 0 get
         ' no header.

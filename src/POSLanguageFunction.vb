@@ -104,7 +104,6 @@ Class POSLanguageFunction
             End If
         Catch ex As Exception
             ' The error is neither logged nor rethrown; callers only see an empty table.
-            Dim strEx As String = ex.ToString
             dtPOSLanguage = New DataTable
         End Try
     End Sub
@@ -191,12 +190,10 @@ Class POSLanguageFunction
                     r = dr(0).Item(strLangID)
                     Return r
                 Catch ex As Exception
-                    Dim strEx As String = ex.ToString
                     r = defaultText
                 End Try
 
             Catch ex As Exception
-                Dim strEx As String = ex.ToString
                 r = defaultText
             End Try
 
